@@ -3,6 +3,7 @@ Imports POSDBSQLFront.POSUtilSQL
 Imports POSDBSQLFront.POSMemberStaff
 Imports pRoMiSeUtil.QRSurvey_FullLoopFunction
 Imports pRoMiSeProgramProperty.ProgramPropertyFunction
+Imports POSPrintReceiptModule.PrintReceiptMySQL
 
 Imports System.Globalization
 

@@ -86,7 +86,7 @@ Public Class POSReceipt
       ' is not marked as a copy.
       If bolHasRedeemLoyalty Then
         '//Print PTT redeem loyalty bill receipt
-        PrepareDataForPTTRedeemLoyaltyReceipt(clsVariable, transDetail.TransactionID, transDetail.ComputerID, paymentDetail.szReceiptNo, True, PreparePrintReceiptFunction.ReprintType.ReprintReceipt)
+        PrepareDataForTELROMEXRedeemLoyaltyReceipt(clsVariable, transDetail.TransactionID, transDetail.ComputerID, paymentDetail.szReceiptNo, True, PreparePrintReceiptFunction.ReprintType.ReprintReceipt)
 
         For i = 0 To noCopy - 1
           '//Start Print PTT redeem to receipt printer
@@ -95,7 +95,7 @@ Public Class POSReceipt
 
         '//Save print PTT redeem loyalty receipt detail into DB For EJournal
         If GetProgramPropertyValue(POSProgramPropertyList, 73, 0) = 1 Then
-          SavePTTRedeemReceiptEJournal(clsVariable, transDetail.TransactionID, transDetail.ComputerID)
+          SaveTELROMEXRedeemReceiptEJournal(clsVariable, transDetail.TransactionID, transDetail.ComputerID)
         End If
       End If
 
@@ -272,7 +272,7 @@ Public Class POSReceipt
     ' printer.
     If bolHasRedeemLoyalty = True Then
       '//Print PTT redeem loyalty bill receipt
-      PrepareDataForPTTRedeemLoyaltyReceipt(clsVariable, transID, transComID, transReceiptNumber, False, PreparePrintReceiptFunction.ReprintType.ReprintReceipt)
+      PrepareDataForTELROMEXRedeemLoyaltyReceipt(clsVariable, transID, transComID, transReceiptNumber, False, PreparePrintReceiptFunction.ReprintType.ReprintReceipt)
       For i = 0 To noCopy - 1
         '//Start print the re-bill receipt to receipt printer
         PrintTransactionReceipt(clsVariable, "", False)
@@ -329,7 +329,7 @@ Public Class POSReceipt
       ' records how many print lines were built.
       InsertErrorDetail(clsVariable.POSDBUtil, clsVariable.POSConn, "Prepare Data From Print Void Redeem")
       '//Print Void PTT redeem loyalty bill receipt
-      PrepareDataForPTTRedeemLoyaltyReceipt(clsVariable, transID, transComID, transReceiptNumber, False, PreparePrintReceiptFunction.ReprintType.PrintVoidTransaction)
+      PrepareDataForTELROMEXRedeemLoyaltyReceipt(clsVariable, transID, transComID, transReceiptNumber, False, PreparePrintReceiptFunction.ReprintType.PrintVoidTransaction)
       InsertErrorDetail(clsVariable.POSDBUtil, clsVariable.POSConn, "Print Void Redeem (Line = " & arrayPOSReceiptData.Count & ")")
       '//Start print the Void bill receipt
       PrintTransactionReceipt(clsVariable, "", False)

@@ -167,7 +167,7 @@ Partial Module PreparePrintReceiptFunction
             noAmountProductInBuffetProduct = PrintReceiptMySQL.GetNoAmountProductInBuffetProduct(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, True)
         End If
 
-        Dim isPrintTableName As Boolean = IsPrintTableName(clsVariable, FrontUtil.clsUtilData.POSCurrentInterface, transDetail.TableID)
+        Dim isPrintTableName As Boolean = PreparePrintReceiptFunction.IsPrintTableName(clsVariable, FrontUtil.clsUtilData.POSCurrentInterface, transDetail.TableID)
 
         Dim saleModeText As String = PrintReceiptMySQL.GetSaleModePrintReceiptText(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.SaleMode)
 
@@ -666,10 +666,10 @@ Partial Module PreparePrintReceiptFunction
                             If FrontUtil.clsUtilData.POSPTTProperty.HasLoyaltyFeature = False Then
                                 isPrintPaymentDetailNormal = True
                             Else
-                                isPrintPaymentDetailNormal = (Not IsPTTPaymentType(paymentDetailIndex))
+                                isPrintPaymentDetailNormal = (Not IsTELROMEXPaymentType(paymentDetailIndex))
                             End If
                         Else
-                            isPrintPaymentDetailNormal = IsPTTPaymentType(paymentDetailIndex)
+                            isPrintPaymentDetailNormal = IsTELROMEXPaymentType(paymentDetailIndex)
                         End If
 
                         'For normail payType, and next time for PTT payType
@@ -1066,11 +1066,11 @@ Partial Module PreparePrintReceiptFunction
             End If
 
             If FrontUtil.clsUtilData.POSPTTProperty.HasLoyaltyFeature = True Then
-                PTT_InsertLoyaltyDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate, isCheckTransactionInFront)
+                TELROMEX_InsertLoyaltyDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate, isCheckTransactionInFront)
             End If
 
             If hasCreditCardSCBPaymentType = True Then
-                PTT_InsertEDCRedeemPointIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate)
+                TELROMEX_InsertEDCRedeemPointIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate)
             End If
 
             If FrontUtil.clsUtilData.POSHasSCDPromotion = True Then

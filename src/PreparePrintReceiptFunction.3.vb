@@ -367,12 +367,12 @@ Partial Module PreparePrintReceiptFunction
                 InsertValueDesignCashCardInfoIntoList(clsVariable, transDetail.TransactionID, transDetail.ComputerID, False)
             End If
             If clsUtilData.POSPTTProperty.HasLoyaltyFeature Then
-                PTT_InsertLoyaltyDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate, isTransExist)
+                TELROMEX_InsertLoyaltyDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate, isTransExist)
             End If
 
             '--- for Insert Redeem Point From PTT EDC
             If isHasPaymentIsRedeemPoint Then
-                PTT_InsertEDCRedeemPointIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate)
+                TELROMEX_InsertEDCRedeemPointIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, transSaleDate)
             End If
 
             '---- Senior Discount

@@ -199,7 +199,7 @@ Partial Module PreparePrintReceiptFunction
                 End If
             End If
 
-            isPrintTableName = IsPrintTableName(clsVariable, FrontUtil.clsUtilData.POSCurrentInterface, CInt(transactionDetail.Rows(0).Item("TableID")))
+            isPrintTableName = PreparePrintReceiptFunction.IsPrintTableName(clsVariable, FrontUtil.clsUtilData.POSCurrentInterface, CInt(transactionDetail.Rows(0).Item("TableID")))
             If isPrintTableName = True Then
                 tableNameString = POSDBSQLFront.POSManageTransaction.GetTableName(clsVariable.POSDBUtil, clsVariable.POSConn, CInt(transactionDetail.Rows(0).Item("TableID")))
             Else
@@ -687,7 +687,7 @@ Partial Module PreparePrintReceiptFunction
                 ' followed by ", ". The same ID can appear more than once. Rates are looked up for
                 ' the POS current date, not the sale date.
                 For i = 0 To paymentDetail.Rows.Count - 1
-                    If paymentDetail(i).Item("PayTypeID") = PayType.PayByCash Then
+                    If paymentDetail.Rows(i).Item("PayTypeID") = PayType.PayByCash Then
                         If paymentDetail.Rows(i).Item("FromCurrencyID") <> currencyID.ThisCountry Then
                             currencystr2 &= paymentDetail.Rows(i).Item("FromCurrencyID") & ", "
                         End If
