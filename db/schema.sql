@@ -54,7 +54,8 @@ CREATE TABLE Export_Sale_OrderDetail (
     TransactionID int NOT NULL, ComputerID int NOT NULL, OrderDetailID int NOT NULL, VATType int NOT NULL DEFAULT 0,
     SalePrice decimal(18,4) NOT NULL DEFAULT 0, ServiceCharge decimal(18,4) NOT NULL DEFAULT 0, DiscountPrice decimal(18,4) NOT NULL DEFAULT 0,
     TotalRetailPriceSCDExemptVAT decimal(18,4) NOT NULL DEFAULT 0, DiscountPriceSCDExemptVAT decimal(18,4) NOT NULL DEFAULT 0,
-    SalePriceSCDExemptVAT decimal(18,4) NOT NULL DEFAULT 0,
+    SalePriceSCDExemptVAT decimal(18,4) NOT NULL DEFAULT 0, SalePriceBeforeVAT decimal(18,4) NOT NULL DEFAULT 0, SalePriceVAT decimal(18,4) NOT NULL DEFAULT 0,
+    TotalRetailPriceBeforeVAT decimal(18,4) NOT NULL DEFAULT 0, ServiceChargeBeforeVAT decimal(18,4) NOT NULL DEFAULT 0, ServiceChargeVAT decimal(18,4) NOT NULL DEFAULT 0,
     PRIMARY KEY (TransactionID, ComputerID, OrderDetailID)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 
@@ -221,8 +222,8 @@ CREATE TABLE DepositOrderOtherIncome LIKE OrderOtherIncome;
 -- Payments, vouchers and promotions
 CREATE TABLE PayDetail (
     TransactionID int NOT NULL, ComputerID int NOT NULL, PayDetailID int NOT NULL, PayTypeID int NOT NULL DEFAULT 1,
-    Amount decimal(18,4) NOT NULL DEFAULT 0, CreditCardType int NOT NULL DEFAULT 0, CreditCardNo varchar(50) NULL, CardHolderName varchar(100) NULL,
-    ChequeNumber varchar(50) NULL, PaidByName varchar(100) NULL, SmartCardID varchar(50) NULL, SmartCardType int NOT NULL DEFAULT 0,
+    Amount decimal(18,4) NOT NULL DEFAULT 0, CreditCardType int NOT NULL DEFAULT 0, CreditCardNo varchar(50) NOT NULL DEFAULT '', CardHolderName varchar(100) NOT NULL DEFAULT '',
+    ChequeNumber varchar(50) NOT NULL DEFAULT '', PaidByName varchar(100) NOT NULL DEFAULT '', SmartCardID varchar(50) NOT NULL DEFAULT '', SmartCardType int NOT NULL DEFAULT 0,
     FromCurrencyID int NOT NULL DEFAULT 0, FromCurrencyPrice decimal(18,4) NOT NULL DEFAULT 0, ExchangeRate decimal(18,4) NOT NULL DEFAULT 1,
     MainCurrencyRatio decimal(18,4) NOT NULL DEFAULT 1, PaymentVAT decimal(18,4) NOT NULL DEFAULT 0, AdjustAmountToPayType int NOT NULL DEFAULT 0,
     IsFromEDC int NOT NULL DEFAULT 0, EDCType int NOT NULL DEFAULT 0,
@@ -343,3 +344,129 @@ CREATE TABLE VSmartLoyaltyCardDetail (
     PRIMARY KEY (TransactionID, ComputerID)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 CREATE TABLE VSmartLoyaltyCardDetailFront LIKE VSmartLoyaltyCardDetail;
+
+-- Tables read by the stand-ins POSRedeemPoint, POSCAsianFeature and POSLinkToOtherSystem.
+
+-- Member points moved by a transaction. Point is signed (reward +, redeem -); a void adds reversal rows with IsVoid = 1.
+CREATE TABLE MemberPointHistory (
+  PointHistoryID int NOT NULL AUTO_INCREMENT,
+  MemberID int NOT NULL,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  PointType tinyint NOT NULL DEFAULT 1 COMMENT '1 reward, 2 redeem as payment, 3 redeem as discount',
+  Point decimal(18,4) NOT NULL DEFAULT 0,
+  PreviousPoint decimal(18,4) NOT NULL DEFAULT 0 COMMENT 'member balance before the transaction',
+  OnlineStatus tinyint NOT NULL DEFAULT 1 COMMENT '1 = balance confirmed by the member server',
+  IsVoid tinyint NOT NULL DEFAULT 0,
+  PRIMARY KEY (PointHistoryID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Current point balance of each member.
+CREATE TABLE MemberRewardPoint (
+  MemberID int NOT NULL,
+  TotalPoint decimal(18,4) NOT NULL DEFAULT 0,
+  OnlineStatus tinyint NOT NULL DEFAULT 1,
+  PRIMARY KEY (MemberID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Member card given to a transaction while the member server was offline.
+CREATE TABLE MemberOfflineTransaction (
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  MemberCode varchar(50) NOT NULL DEFAULT '',
+  CalculateRewardStatus int NOT NULL DEFAULT 0 COMMENT '0 pending, 1 calculated, 99 no reward',
+  PRIMARY KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+CREATE TABLE PrepaidCard (
+  CardNo varchar(50) NOT NULL,
+  MemberID int NOT NULL DEFAULT 0,
+  CurrentAmountMoney decimal(18,4) NOT NULL DEFAULT 0,
+  Activated tinyint NOT NULL DEFAULT 1,
+  ExpireDate date NULL,
+  PRIMARY KEY (CardNo),
+  KEY (MemberID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Prepaid card movements of a transaction; Amount of a payment is negative, CurrentAmountMoney is the balance after it.
+CREATE TABLE PrepaidCardHistory (
+  PrepaidHistoryID int NOT NULL AUTO_INCREMENT,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  CardNo varchar(50) NOT NULL DEFAULT '',
+  PrepaidType tinyint NOT NULL DEFAULT 1 COMMENT '1 top-up, 2 payment, 3 void top-up, 4 void payment',
+  Amount decimal(18,4) NOT NULL DEFAULT 0,
+  CurrentAmountMoney decimal(18,4) NOT NULL DEFAULT 0,
+  PrepaidComment varchar(100) NULL COMMENT 'top-up receipt used for a payment',
+  PRIMARY KEY (PrepaidHistoryID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- CAsian system: the pay type that pays with redeem points (one row, or none).
+CREATE TABLE CAC_RedeemPointPayType (
+  PayTypeID int NOT NULL,
+  PRIMARY KEY (PayTypeID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Counter-service invoice paid by a transaction and its detail lines.
+CREATE TABLE CAC_CounterServiceInvoice (
+  InvoiceID int NOT NULL AUTO_INCREMENT,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  InvoiceNo varchar(50) NOT NULL DEFAULT '',
+  Customer_Name varchar(200) NOT NULL DEFAULT '',
+  PRIMARY KEY (InvoiceID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+CREATE TABLE CAC_CounterServiceInvoiceDetail (
+  InvoiceDetailID int NOT NULL AUTO_INCREMENT,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  Payment_Detail varchar(255) NOT NULL DEFAULT '',
+  IsPrintInReceipt tinyint NOT NULL DEFAULT 1,
+  PRIMARY KEY (InvoiceDetailID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Member privileges used by a transaction, with what remains after it.
+CREATE TABLE CAC_MemberPrivilegeUse (
+  PrivilegeUseID int NOT NULL AUTO_INCREMENT,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  PrivilegeName varchar(100) NOT NULL DEFAULT '',
+  RemainAmount decimal(18,4) NOT NULL DEFAULT 0,
+  PrivilegeExpireDate date NULL,
+  PRIMARY KEY (PrivilegeUseID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Loyalty points generated by a transaction and whether the loyalty server accepted them.
+CREATE TABLE CAC_GenerateReward (
+  RewardID int NOT NULL AUTO_INCREMENT,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  RewardType tinyint NOT NULL DEFAULT 0 COMMENT '0 reward, 1 redeem as payment',
+  MemberCode varchar(50) NULL,
+  PreviousRewardPoint decimal(18,4) NOT NULL DEFAULT 0,
+  TransactionRewardPoint decimal(18,4) NOT NULL DEFAULT 0,
+  SuccessSendToLoyalty tinyint NOT NULL DEFAULT 0,
+  PRIMARY KEY (RewardID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+
+-- Cash-card (value design) movements of a transaction; a void adds rows with IsVoid = 1.
+CREATE TABLE ValueDesign_CashCardHistory (
+  CashCardHistoryID int NOT NULL AUTO_INCREMENT,
+  TransactionID int NOT NULL,
+  ComputerID int NOT NULL,
+  CardID varchar(50) NOT NULL DEFAULT '',
+  FunctionType tinyint NOT NULL DEFAULT 2 COMMENT '2, 4 top-up; 3, 5 payment',
+  Amount decimal(18,4) NOT NULL DEFAULT 0,
+  BonusAmount decimal(18,4) NOT NULL DEFAULT 0,
+  TotalBalance decimal(18,4) NULL COMMENT 'card balance after the movement',
+  IsVoid tinyint NOT NULL DEFAULT 0,
+  PRIMARY KEY (CashCardHistoryID),
+  KEY (TransactionID, ComputerID)
+) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;

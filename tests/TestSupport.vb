@@ -25,6 +25,21 @@ Friend Module TestSupport
         script.Execute()
     End Sub
 
+    ''' <summary>Empties every table of the test database.</summary>
+    Friend Sub ResetDatabase(conn As MySqlConnection)
+        Dim tables As New List(Of String)
+        Using cmd As New MySqlCommand("SELECT table_name FROM information_schema.tables WHERE table_schema = DATABASE() AND table_type = 'BASE TABLE'", conn)
+            Using reader = cmd.ExecuteReader()
+                While reader.Read()
+                    tables.Add(reader.GetString(0))
+                End While
+            End Using
+        End Using
+        Using cmd As New MySqlCommand(String.Join(" ", tables.Select(Function(t) "TRUNCATE TABLE `" & t & "`;")), conn)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     Friend Function QueryValue(conn As MySqlConnection, sql As String) As Object
         Using cmd As New MySqlCommand(sql, conn)
             Return cmd.ExecuteScalar()
