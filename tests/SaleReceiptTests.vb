@@ -1,9 +1,14 @@
-Imports System.Text.RegularExpressions
+Imports FrontUtil
 Imports POSTypeClass
 
-''' <summary>Issue jobs: sale receipt, bill detail, bill lines, cancel-bill slip and reprint (data/sale.sql).</summary>
+''' <summary>The sale receipt and its reprint, on the paid sale of data/sale.sql.</summary>
 Public Class SaleReceiptTests
     Inherits JobTestBase
+
+    Public Sub New()
+        Seed(Conn, "sale.sql")
+        clsUtilData.POSStaffData = New StaffData With {.szStaffCode = "S007", .szStaffFirstName = "Anong"}
+    End Sub
 
     Private Shared Function SaleTransaction() As Data_TransactionDetail
         Dim trans As New Data_TransactionDetail With {.TransactionID = 1001, .ComputerID = 1, .SaleMode = 1, .OpenTime = #12/15/2026 12:00:00 PM#, .SaleDate = #12/15/2026#}
@@ -18,23 +23,95 @@ Public Class SaleReceiptTests
         Return trans
     End Function
 
-    Private Shared Function CashPayment() As Data_PaymentResult
+    ' The cash payment as the POS program hands it over: 205 taken for the bill, 295 given back.
+    Private Shared Function CashPayment(Optional otherReceiptPrinterID As Integer = 0) As Data_PaymentResult
         Dim result As New Data_PaymentResult With {.szReceiptNo = "INV2612/000015", .iReceptDocType = 8, .dPaidTime = #12/15/2026 12:30:00 PM#}
-        result.arrayTransactionPayment.Add(New PaymentDetail_Data With {.PayID = 1, .PayTypeID = 1, .PayPrice = 500, .CashChange = 295, .IsDisplayCashChange = True, .PayTypeDisplayName = "Cash"})
+        result.arrayTransactionPayment.Add(New PaymentDetail_Data With {.PayID = 1, .PayTypeID = 1, .PayPrice = 205, .CashChange = 295,
+            .IsDisplayCashChange = True, .PayTypeDisplayName = "Cash", .OtherReceiptPrinterID = otherReceiptPrinterID})
         Return result
     End Function
 
-    Private Function PrintSale(noCopy As Integer, Optional copyPrinters As String() = Nothing) As List(Of KeyValuePair(Of String, String))
-        Seed(Conn, "sale.sql")
-        Return PrintedDocuments(Sub() Receipt.PrintTransactionRceipt(SaleTransaction(), noCopy, CashPayment(), "", 2, #12/15/2026#, 1, If(copyPrinters, New String() {}), SaleTransaction()))
+    Private Function PrintSale(noCopy As Integer, Optional payment As Data_PaymentResult = Nothing, Optional copyPrinters As String() = Nothing) As List(Of KeyValuePair(Of String, String))
+        Return PrintedDocuments(Sub() Receipt.PrintTransactionRceipt(SaleTransaction(), noCopy, If(payment, CashPayment()), "", 2, #12/15/2026#, 1,
+                                                                      If(copyPrinters, New String() {}), SaleTransaction()))
     End Function
 
     <Fact>
-    Public Sub SaleReceiptPrintsHeaderItemsTotalsPaymentAndFooter()
+    Public Sub SaleReceiptPrintsHeaderItemsTotalsVATPaymentAndFooter()
         Dim docs = PrintSale(1)
-        Assert.Single(docs)
-        Console.WriteLine(docs(0).Value)
-        Assert.Equal("ReceiptPrinter", docs(0).Key)
+        Assert.Equal("ReceiptPrinter", Assert.Single(docs).Key)
+        AssertInOrder(docs(0).Value, "Blue Lotus Cafe", "Tax ID 0105551234567", "INV2612/000015", "S007 Anong", "No Customer : 2",
+                      "Latte", "2", "120.00", "Espresso", "1", "50.00", "Croissant", "1", "45.00", "-10.00", "205.00",
+                      "Cash 500.00", "295.00", "VATable", "191.59", "VAT 7%", "13.41", "Thank you, come again", "Printed on POS-1")
+    End Sub
+
+    <Fact>
+    Public Sub CopiesPrintOnEveryCopyQueueAndCarryTheCopyNumber()
+        Dim docs = PrintSale(2, copyPrinters:={"CopyPrinter"})
+        Assert.Equal({"ReceiptPrinter", "CopyPrinter", "ReceiptPrinter", "CopyPrinter"}, docs.Select(Function(d) d.Key))
+        Assert.DoesNotContain("Copy", docs(0).Value)
+        Assert.StartsWith("Copy # 1", docs(2).Value.TrimStart())
+        Assert.All(docs, Sub(d) Assert.Contains("INV2612/000015", d.Value))
+    End Sub
+
+    <Fact>
+    Public Sub PaymentWithItsOwnReceiptPrinterPrintsOnThatQueue()
+        Dim docs = PrintSale(1, CashPayment(otherReceiptPrinterID:=2))
+        Assert.Equal("CopyPrinter", Assert.Single(docs).Key)
+    End Sub
+
+    <Fact>
+    Public Sub ShortReceiptTypeChoosesWhichReceiptsPrint()
+        clsUtilData.POSPrintShortReceiptType = PrintShortReceiptType.OnlyPrintShortReceipt
+        Dim shortOnly = PrintSale(2)
+        Dim shortText = Assert.Single(shortOnly).Value
+        Assert.Contains("205.00", shortText)
+        Assert.DoesNotContain("Espresso", shortText)
+
+        clsUtilData.POSPrintShortReceiptType = PrintShortReceiptType.PrintNormalReceiptAndShortReceipt
+        Dim both = PrintSale(1)
+        Assert.Equal(2, both.Count)
+        Assert.Contains("Espresso", both(0).Value)
+        Assert.Equal(shortText.Length, both(1).Value.Length)
+    End Sub
+
+    <Fact>
+    Public Sub EJournalKeepsOneReceiptHoweverManyCopiesAndNoneWhenOff()
+        PrintSale(2)
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM EPrintReceiptDetail"))
+
+        SetProgramProperty(73, 1)
+        PrintSale(2)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM EPrintReceiptTransactionDetail WHERE TransactionID = 1001 AND ComputerID = 1"))
+        Assert.Equal(1, Count("SELECT COUNT(DISTINCT PrintReceiptType, PrintNo) FROM EPrintReceiptDetail WHERE TransactionID = 1001"))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM EPrintReceiptDetail WHERE TransactionID = 1001 AND CenterText = 'Blue Lotus Cafe'"))
+    End Sub
+
+    <Fact>
+    Public Sub LoyaltyRedemptionAddsTheRedeemSlip()
+        Seed(Conn, "loyalty.sql")
+        clsUtilData.POSPTTProperty.HasLoyaltyFeature = True
+        Dim docs = PrintSale(1)
+        Assert.Equal(2, docs.Count)
+        Assert.Contains("Espresso", docs(0).Value)
+        Assert.Contains("7788", docs(1).Value)
+        Assert.DoesNotContain("Espresso", docs(1).Value)
+    End Sub
+
+    <Fact>
+    Public Sub SaleWithoutPaymentRowsPrintsNoPaymentLines()
+        Dim docs = PrintSale(1, New Data_PaymentResult With {.szReceiptNo = "INV2612/000015", .iReceptDocType = 8})
+        Dim text = Assert.Single(docs).Value
+        AssertInOrder(text, "Latte", "205.00", "Thank you, come again")
+        Assert.DoesNotContain("Cash", text)
+    End Sub
+
+    <Fact>
+    Public Sub ReprintPrintsTheReceiptUnderItsReprintHeaderAndRecordsIt()
+        SetProgramProperty(73, 1)
+        Dim docs = PrintedDocuments(Sub() Receipt.RePrintTransactionReceipt(1001, 1, "INV2612/000015", 1, 1, 1))
+        AssertInOrder(Assert.Single(docs).Value, "พิมพ์ซ", "S007 Anong", "Blue Lotus Cafe", "INV2612/000015", "Latte", "120.00", "205.00", "Thank you, come again")
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM EPrintReceiptPrintTime WHERE TransactionID = 1001 AND PrintReceiptType = 1"))
     End Sub
 
 End Class

@@ -46,6 +46,16 @@ Friend Module TestSupport
         End Using
     End Function
 
+    ''' <summary>Asserts that the parts stand in the text in this order.</summary>
+    Friend Sub AssertInOrder(text As String, ParamArray parts As String())
+        Dim position = 0
+        For Each part In parts
+            Dim found = text.IndexOf(part, position, StringComparison.Ordinal)
+            Assert.True(found >= 0, "'" & part & "' missing after position " & position & " in:" & vbLf & text)
+            position = found + part.Length
+        Next
+    End Sub
+
     Private Function RunTool(fileName As String, arguments As String) As String
         Dim info As New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p = Process.Start(info)
