@@ -56,7 +56,7 @@ Friend Module TestSupport
         Next
     End Sub
 
-    Private Function RunTool(fileName As String, arguments As String) As String
+    Friend Function RunTool(fileName As String, arguments As String) As String
         Dim info As New ProcessStartInfo(fileName, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p = Process.Start(info)
             Dim output = p.StandardOutput.ReadToEnd()
