@@ -154,7 +154,6 @@ CREATE TABLE HistoryOfCreateTransactionFromVoidTransaction (
     CreateFromStaffID int NOT NULL DEFAULT 0, CreateDateTime datetime NULL,
     PRIMARY KEY (TransactionID, ComputerID)
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
-CREATE TABLE HistoryOfRePrintBill (TransactionID int NOT NULL, ComputerID int NOT NULL, PrintStaffID int NOT NULL DEFAULT 0, PrintDateTime datetime NULL) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 
 CREATE TABLE Staffs (
     StaffID int NOT NULL PRIMARY KEY, StaffCode varchar(50) NOT NULL DEFAULT '', StaffFirstName varchar(100) NOT NULL DEFAULT '',
@@ -166,7 +165,7 @@ CREATE TABLE HistoryOfChangeDetailSubmitOrder (
     ProductPrice decimal(18,4) NOT NULL DEFAULT 0, OrderAmount decimal(18,4) NOT NULL DEFAULT 0, ChangeAmount decimal(18,4) NOT NULL DEFAULT 0,
     ChangeDateTime datetime NULL, FrontFunctionID int NOT NULL DEFAULT 0
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
-CREATE TABLE HistoryOfPrintBillDetail (TransactionID int NOT NULL, ComputerID int NOT NULL, FrontFunctionID int NOT NULL DEFAULT 0, PrintDateTime datetime NULL, HistoryNote varchar(255) NULL) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
+CREATE TABLE HistoryOfPrintBillDetail (TransactionID int NOT NULL, ComputerID int NOT NULL, FrontFunctionID int NOT NULL DEFAULT 0, PrintStaffID int NOT NULL DEFAULT 0, PrintDateTime datetime NULL, HistoryNote varchar(255) NULL) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 CREATE TABLE ReasonOrderDetail (TransactionID int NOT NULL, ComputerID int NOT NULL, FrontFunctionID int NOT NULL DEFAULT 0, ReasonID int NOT NULL DEFAULT 0, HistoryDateTime datetime NULL) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 CREATE TABLE ReasonText (ReasonID int NOT NULL PRIMARY KEY, ReasonText varchar(255) NOT NULL DEFAULT '', Ordering int NOT NULL DEFAULT 0) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 

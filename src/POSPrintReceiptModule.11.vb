@@ -142,7 +142,7 @@ Partial Module POSPrintReceiptModule
             ' A type not listed here leaves fontStyle at 0.
             Select Case objData.PrintLineType
                 Case PrintDataListToPrinter_Data.ReceiptLineType.QRCode
-                    fontStyle = LineStyle.NoLine
+                    fontStyle = LineStyle.QRCode
                 Case PrintDataListToPrinter_Data.ReceiptLineType.BarCode
                     fontStyle = LineStyle.BarCode
                 Case PrintDataListToPrinter_Data.ReceiptLineType.Image

@@ -15,24 +15,24 @@ Namespace POSCAsianFeature
         Public Shared Function GetCounterServiceInvoiceDetail(ByVal db As POSMySQL.POSControl.CDBUtil, ByVal cn As MySqlConnection, ByVal tid As Integer, ByVal cid As Integer, ByVal filter As String) As DataTable
             Dim sql As String = "SELECT InvoiceNo, Customer_Name FROM CAC_CounterServiceInvoice WHERE TransactionID = @p0 AND ComputerID = @p1"
             If filter <> "" Then sql &= " AND (" & filter & ")"
-            Return POSRedeemPoint.ParamSql.List(cn, sql & " ORDER BY InvoiceID", tid, cid)
+            Return POSDBSQLFront.SQLParam.Query(cn, sql & " ORDER BY InvoiceID", tid, cid)
         End Function
 
         ''' <summary>The detail lines of the transaction's counter-service invoice.</summary>
         Public Shared Function GetCounterServiceInvoiceOrderDetail(ByVal db As POSMySQL.POSControl.CDBUtil, ByVal cn As MySqlConnection, ByVal tid As Integer, ByVal cid As Integer) As DataTable
-            Return POSRedeemPoint.ParamSql.List(cn, "SELECT Payment_Detail, IsPrintInReceipt FROM CAC_CounterServiceInvoiceDetail" &
+            Return POSDBSQLFront.SQLParam.Query(cn, "SELECT Payment_Detail, IsPrintInReceipt FROM CAC_CounterServiceInvoiceDetail" &
                 " WHERE TransactionID = @p0 AND ComputerID = @p1 ORDER BY InvoiceDetailID", tid, cid)
         End Function
 
         ''' <summary>Member privileges used by the transaction with what is left of each.</summary>
         Public Shared Function GetMemberPrivilegeUseDetail(ByVal db As POSMySQL.POSControl.CDBUtil, ByVal cn As MySqlConnection, ByVal tid As Integer, ByVal cid As Integer) As DataTable
-            Return POSRedeemPoint.ParamSql.List(cn, "SELECT PrivilegeName, RemainAmount, PrivilegeExpireDate FROM CAC_MemberPrivilegeUse" &
+            Return POSDBSQLFront.SQLParam.Query(cn, "SELECT PrivilegeName, RemainAmount, PrivilegeExpireDate FROM CAC_MemberPrivilegeUse" &
                 " WHERE TransactionID = @p0 AND ComputerID = @p1 ORDER BY PrivilegeUseID", tid, cid)
         End Function
 
         ''' <summary>Loyalty points of the transaction: rewardType 0 reward, 1 redeem payment; sentOnly keeps the rows the loyalty server accepted.</summary>
         Public Shared Function GetGenerateRewardData(ByVal db As POSMySQL.POSControl.CDBUtil, ByVal cn As MySqlConnection, ByVal tid As Integer, ByVal cid As Integer, ByVal rewardType As Integer, ByVal sentOnly As Boolean) As DataTable
-            Return POSRedeemPoint.ParamSql.List(cn, "SELECT MemberCode, PreviousRewardPoint, TransactionRewardPoint, SuccessSendToLoyalty FROM CAC_GenerateReward" &
+            Return POSDBSQLFront.SQLParam.Query(cn, "SELECT MemberCode, PreviousRewardPoint, TransactionRewardPoint, SuccessSendToLoyalty FROM CAC_GenerateReward" &
                 " WHERE TransactionID = @p0 AND ComputerID = @p1 AND RewardType = @p2 AND (@p3 = 0 OR SuccessSendToLoyalty <> 0) ORDER BY RewardID",
                 tid, cid, rewardType, If(sentOnly, 1, 0))
         End Function

@@ -25,17 +25,17 @@ Namespace POSCalculateDataForExport
             End If
             lines &= " JOIN " & transTable & " ot ON ot.TransactionID = od.TransactionID AND ot.ComputerID = od.ComputerID WHERE od.TransactionID = @p0 AND od.ComputerID = @p1"
             Try
-                POSRedeemPoint.ParamSql.Execute(cn, "DELETE FROM Export_Sale_OrderDetail WHERE TransactionID = @p0 AND ComputerID = @p1", tid, cid)
-                POSRedeemPoint.ParamSql.Execute(cn, "DELETE FROM Export_Sale_OrderPromotionDiscountDetail WHERE TransactionID = @p0 AND ComputerID = @p1", tid, cid)
+                POSDBSQLFront.SQLParam.Exec(cn, "DELETE FROM Export_Sale_OrderDetail WHERE TransactionID = @p0 AND ComputerID = @p1", tid, cid)
+                POSDBSQLFront.SQLParam.Exec(cn, "DELETE FROM Export_Sale_OrderPromotionDiscountDetail WHERE TransactionID = @p0 AND ComputerID = @p1", tid, cid)
                 ' R = VAT share of a VAT-including amount.
-                POSRedeemPoint.ParamSql.Execute(cn, "INSERT INTO Export_Sale_OrderDetail (TransactionID, ComputerID, OrderDetailID, VATType, SalePrice, DiscountPrice, ServiceCharge," &
+                POSDBSQLFront.SQLParam.Exec(cn, "INSERT INTO Export_Sale_OrderDetail (TransactionID, ComputerID, OrderDetailID, VATType, SalePrice, DiscountPrice, ServiceCharge," &
                     " SalePriceBeforeVAT, SalePriceVAT, TotalRetailPriceBeforeVAT, ServiceChargeBeforeVAT, ServiceChargeVAT, TotalRetailPriceSCDExemptVAT, DiscountPriceSCDExemptVAT, SalePriceSCDExemptVAT)" &
                     " SELECT @p0, @p1, OrderDetailID, VATType, Sale, Retail - Sale, SC, Sale - Sale * IF(IsSCD, 0, R), Sale * IF(IsSCD, 0, R), Retail - Retail * R, SC - SC * R, SC * R," &
                     " IF(IsSCD, Retail * R, 0), IF(IsSCD, Retail - Sale, 0), IF(IsSCD, Retail * R, 0)" &
                     " FROM (SELECT l.*, l.Sale * l.ServiceChargePercent / 100 AS SC, IF(l.VATType <> 0, l.VATPercent / (100 + l.VATPercent), 0) AS R," &
                     " (l.VATType <> 0 AND l.Retail <> l.Sale AND EXISTS (SELECT 1 FROM SCDDiscount_Detail WHERE TransactionID = @p0 AND ComputerID = @p1)) AS IsSCD" &
                     " FROM (" & lines & ") l) x", tid, cid)
-                POSRedeemPoint.ParamSql.Execute(cn, "INSERT INTO Export_Sale_OrderPromotionDiscountDetail (TransactionID, ComputerID, OrderDetailID, TypeID, PriceGroupID, DiscountPrice, DiscountPriceBeforeVAT, DiscountPriceVAT)" &
+                POSDBSQLFront.SQLParam.Exec(cn, "INSERT INTO Export_Sale_OrderPromotionDiscountDetail (TransactionID, ComputerID, OrderDetailID, TypeID, PriceGroupID, DiscountPrice, DiscountPriceBeforeVAT, DiscountPriceVAT)" &
                     " SELECT @p0, @p1, OrderDetailID, TypeID, PriceGroupID, SUM(DiscountPrice), SUM(DiscountPrice - DiscountVAT), SUM(DiscountVAT)" &
                     " FROM (SELECT opd.OrderDetailID, opd.TypeID, opd.PriceGroupID, opd.DiscountPrice," &
                     " opd.DiscountPrice * IF(es.VATType <> 0 AND es.DiscountPriceSCDExemptVAT = 0, ot.VATPercent / (100 + ot.VATPercent), 0) AS DiscountVAT" &

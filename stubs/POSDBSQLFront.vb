@@ -263,7 +263,7 @@ Namespace POSDBSQLFront
     Public Class POSManageTransactionHistory
 
         Public Shared Function GetLastRePrintBill(ByVal db As CDBUtil, ByVal cn As MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer) As DataTable
-            Return SQLParam.Query(cn, "SELECT * FROM HistoryOfRePrintBill WHERE TransactionID = @p0 AND ComputerID = @p1 ORDER BY PrintDateTime DESC LIMIT 1", transID, transComID)
+            Return SQLParam.Query(cn, "SELECT * FROM HistoryOfPrintBillDetail WHERE TransactionID = @p0 AND ComputerID = @p1 AND FrontFunctionID = 5 ORDER BY PrintDateTime DESC LIMIT 1", transID, transComID)
         End Function
 
         ''' <summary>The create-from-void history row; that table holds only this history type (29), so historyTypeID selects nothing more.</summary>

@@ -7,12 +7,11 @@ Namespace POSLinkToOtherSystem
     ''' </summary>
     Public Class ClassLink2OtherSystem
         Public HasValueDesignCashCardFeature As Boolean
-        Public DBUtil As POSMySQL.POSControl.CDBUtil
         Public Conn As MySqlConnection
 
         ''' <summary>Cash-card movements of the transaction (FunctionType 2, 4 top-up; 3, 5 payment), or of its void.</summary>
         Public Function ValueDesign_CashCardInfoForPrintReceipt(ByVal tid As Integer, ByVal cid As Integer, ByVal isForVoidBill As Boolean) As DataTable
-            Return POSRedeemPoint.ParamSql.List(Conn, "SELECT FunctionType, CardID, Amount, BonusAmount, TotalBalance, 0 AS AlreadyProcess" &
+            Return POSDBSQLFront.SQLParam.Query(Conn, "SELECT FunctionType, CardID, Amount, BonusAmount, TotalBalance, 0 AS AlreadyProcess" &
                 " FROM ValueDesign_CashCardHistory WHERE TransactionID = @p0 AND ComputerID = @p1 AND IsVoid = @p2 ORDER BY CashCardHistoryID",
                 tid, cid, If(isForVoidBill, 1, 0))
         End Function

@@ -17,7 +17,7 @@ Namespace POSPaymentFunction
         End Sub
 
         Private Sub AddPaymentLines(ByVal cn As MySqlConnection, ByVal tid As Integer, ByVal cid As Integer, ByVal receiptLines As List(Of POSTypeClass.PrintReceiptOrder_Data), ByVal payTypeFunction As Integer, ByVal sign As Integer)
-            Dim dt As DataTable = POSRedeemPoint.ParamSql.List(cn, "SELECT IFNULL(pt.DisplayName, '') AS DisplayName, IFNULL(pd.CreditCardNo, '') AS CreditCardNo, pd.Amount" &
+            Dim dt As DataTable = POSDBSQLFront.SQLParam.Query(cn, "SELECT IFNULL(pt.DisplayName, '') AS DisplayName, IFNULL(pd.CreditCardNo, '') AS CreditCardNo, pd.Amount" &
                 " FROM PayDetail pd JOIN PayType pt ON pt.TypeID = pd.PayTypeID" &
                 " WHERE pd.TransactionID = @p0 AND pd.ComputerID = @p1 AND pt.PayTypeFunction = @p2 ORDER BY pd.PayDetailID", tid, cid, payTypeFunction)
             For Each row As DataRow In dt.Rows

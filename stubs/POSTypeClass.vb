@@ -296,6 +296,7 @@ Namespace POSTypeClass
     Public Enum LineStyle As Integer
         Material = 1
         NoLine = 6
+        QRCode = 15
         [Double] = 7
         [Single] = 8
         Text = 9

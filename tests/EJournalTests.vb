@@ -24,7 +24,7 @@ Public Class EJournalTests
 
     <Fact>
     Public Sub ReprintGoesToThePrinterOfThePaymentsReceiptForm()
-        Count("UPDATE PayType SET OtherReceiptPrinterID = 2 WHERE TypeID = 1")
+        Execute("UPDATE PayType SET OtherReceiptPrinterID = 2 WHERE TypeID = 1")
         Dim docs = PrintedDocuments(Sub() Receipt.RePrintTransactionReceipt(1001, 1, "INV2612/000015", 1, 1, 1))
         Assert.Equal("CopyPrinter", Assert.Single(docs).Key)
     End Sub
@@ -87,7 +87,7 @@ Public Class EJournalTests
             AssertInOrder(docs(copy * 2).Value, "Blue Lotus Cafe", "Latte", "120.00")
             AssertInOrder(docs(copy * 2 + 1).Value, "Redeem slip", "Points", "50")
         Next
-        Dim pdfs = Directory.GetFiles(PdfFolder, "*.pdf").OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).Reverse().Take(4).ToList()
+        Dim pdfs = NewestPdfs(4)
         Assert.All(pdfs, Sub(f) Assert.Contains("Kinnari", RunTool("pdffonts", """" & f & """")))
         Assert.Contains(pdfs, Function(f) RunTool("pdfimages", "-list """ & f & """").Contains("image"))
     End Sub
@@ -95,11 +95,10 @@ Public Class EJournalTests
     <Fact>
     Public Sub MissingEJournalFontFallsBackToTheShopFontAndNothingStoredPrintsNoText()
         Seed(Conn, "ejournal.sql")
-        Count("DELETE FROM EPrintReceiptDetailFontType")
+        Execute("DELETE FROM EPrintReceiptDetailFontType")
         Dim docs = PrintedDocuments(Sub() Receipt.PrintTransactionFromEJournal(1001, 1, 0, 0, "", 1))
         Assert.Equal(2, docs.Count)
-        Dim newest = Directory.GetFiles(PdfFolder, "*.pdf").OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).Last()
-        Assert.DoesNotContain("Kinnari", RunTool("pdffonts", """" & newest & """"))
+        Assert.DoesNotContain("Kinnari", RunTool("pdffonts", """" & NewestPdfs(1).Single() & """"))
 
         Dim empty = PrintedDocuments(Sub() Receipt.PrintTransactionFromEJournal(1001, 1, 0, 9, "", 1))
         Assert.All(empty, Sub(d) Assert.Equal("", d.Value.Trim()))

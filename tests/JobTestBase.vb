@@ -46,6 +46,12 @@ Public MustInherit Class JobTestBase
         CType(clsUtilData.POSProgramPropertyList, DataTable).Rows.Add(propertyID, 0, value, "")
     End Sub
 
+    Protected Sub Execute(sql As String)
+        Using cmd As New MySqlCommand(sql, Conn)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     Protected Function Count(sql As String) As Integer
         Return CInt(QueryValue(Conn, sql))
     End Function

@@ -109,8 +109,9 @@ Public Class SaleReceiptTests
     <Fact>
     Public Sub ReprintPrintsTheReceiptUnderItsReprintHeaderAndRecordsIt()
         SetProgramProperty(73, 1)
+        Execute("INSERT INTO HistoryOfPrintBillDetail (TransactionID, ComputerID, FrontFunctionID, PrintStaffID, PrintDateTime) VALUES (1001, 1, 5, 9, '2026-12-15 14:00:00')")
         Dim docs = PrintedDocuments(Sub() Receipt.RePrintTransactionReceipt(1001, 1, "INV2612/000015", 1, 1, 1))
-        AssertInOrder(Assert.Single(docs).Value, "พิมพ์ซ", "S007 Anong", "Blue Lotus Cafe", "INV2612/000015", "Latte", "120.00", "205.00", "Thank you, come again")
+        AssertInOrder(Assert.Single(docs).Value, "พิมพ์ซ", "1", "S009 Boon", "Blue Lotus Cafe", "INV2612/000015", "Latte", "120.00", "205.00", "Thank you, come again")
         Assert.Equal(1, Count("SELECT COUNT(*) FROM EPrintReceiptPrintTime WHERE TransactionID = 1001 AND PrintReceiptType = 1"))
     End Sub
 

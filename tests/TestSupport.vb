@@ -65,6 +65,11 @@ Friend Module TestSupport
         End Using
     End Function
 
+    ''' <summary>The files of the last printed PDFs, newest first.</summary>
+    Friend Function NewestPdfs(count As Integer) As List(Of String)
+        Return Directory.GetFiles(PdfFolder, "*job_*.pdf").OrderByDescending(Function(f) CInt(Regex.Match(f, "job_(\d+)").Groups(1).Value)).Take(count).ToList()
+    End Function
+
     ''' <summary>
     ''' Runs the job and returns the text of each document it printed, in print order, with the
     ''' queue it went to. It waits until CUPS has no job left.

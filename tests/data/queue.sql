@@ -1,4 +1,4 @@
--- Queues of shop 1 on 2026-12-15 (group A): front queue 12 with 10 and 11 waiting before it, 9 served, 13 later, 8 of the day before; back queue 20; the ticket's header (17) and footer (10).
+-- Queues of shop 1, group A: front queue 12 (2026-12-15 12:10) with 10 and 11 waiting before it, 9 served, 13 later, 8 of the day before; back queue 20; the ticket's header (17) and footer (10).
 INSERT INTO QueueCustomerGroup (QueueGroupID, QueueGroupDisplayCode) VALUES (1, 'A');
 INSERT INTO ReceiptHeaderFooter (ProductLevelID, LineType, LineOrder, TextInLine) VALUES (1, 17, 1, 'Queue ticket'), (1, 10, 1, 'Please wait for your call');
 INSERT INTO QueueCustomerFront (QueueID, ShopID, QueueGroupID, QueueIndex, CustomerName, NoOfCustomer, QueueDate, InsertDateTime, QueueStatusID) VALUES
