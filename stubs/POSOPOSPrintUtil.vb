@@ -22,23 +22,7 @@ Namespace POSOPOSPrintUtil
 
         ''' <summary>Word wrap to width characters; longer words are broken.</summary>
         Private Shared Function Wrap(text As String, width As Integer) As List(Of String)
-            Dim lines As New List(Of String)
-            Dim current As String = ""
-            For Each word As String In text.Split(" "c)
-                Dim candidate As String = If(current = "", word, current & " " & word)
-                If candidate.Length <= width Then
-                    current = candidate
-                    Continue For
-                End If
-                If current <> "" Then lines.Add(current)
-                While word.Length > width AndAlso width > 0
-                    lines.Add(word.Substring(0, width))
-                    word = word.Substring(width)
-                End While
-                current = word
-            Next
-            lines.Add(current)
-            Return lines
+            Return PrintUtilNET.TextWrap.Lines(text, width, Function(part) part.Length)
         End Function
 
         Public Shared Sub PrintLeft(printer As FrontUtil.OPOSPrinter, text As String, codePage As Integer, fontGroupSize As Integer, isUnderLine As Boolean, isBold As Boolean, isDoubleSize As Boolean)

@@ -3,6 +3,34 @@ Imports ZXing
 
 Namespace PrintUtilNET
 
+    ''' <summary>Word wrap shared by the page and the OPOS layouts: measure gives a text's width in the unit of width.</summary>
+    Friend Class TextWrap
+        Friend Shared Function Lines(text As String, width As Single, measure As Func(Of String, Single)) As List(Of String)
+            Dim result As New List(Of String)
+            Dim current As String = ""
+            For Each word As String In text.Split(" "c)
+                Dim candidate As String = If(current = "", word, current & " " & word)
+                If measure(candidate) <= width Then
+                    current = candidate
+                    Continue For
+                End If
+                If current <> "" Then result.Add(current)
+                ' A word longer than a line is broken into the longest pieces that fit (at least one character).
+                While word.Length > 1 AndAlso measure(word) > width
+                    Dim n As Integer = word.Length - 1
+                    While n > 1 AndAlso measure(word.Substring(0, n)) > width
+                        n -= 1
+                    End While
+                    result.Add(word.Substring(0, n))
+                    word = word.Substring(n)
+                End While
+                current = word
+            Next
+            result.Add(current)
+            Return result
+        End Function
+    End Class
+
     ''' <summary>All X, Y and widths are millimetres. Functions return the Y below what they printed.
     ''' Column grid of the multi-column rows: amount 0-15 %, name to 55 %, middle amount right-aligned at 75 %, right amount at the right edge.</summary>
     Public Class PritUtilNET
@@ -44,27 +72,7 @@ Namespace PrintUtilNET
 
         ''' <summary>Word wrap to width mm; words longer than a line are broken.</summary>
         Private Shared Function Wrap(g As Graphics, font As Font, text As String, width As Single) As String()
-            Dim lines As New List(Of String)
-            Dim current As String = ""
-            For Each word As String In text.Split(" "c)
-                Dim candidate As String = If(current = "", word, current & " " & word)
-                If TextWidth(g, font, candidate) <= width Then
-                    current = candidate
-                    Continue For
-                End If
-                If current <> "" Then lines.Add(current)
-                While word.Length > 1 AndAlso TextWidth(g, font, word) > width
-                    Dim n As Integer = word.Length - 1
-                    While n > 1 AndAlso TextWidth(g, font, word.Substring(0, n)) > width
-                        n -= 1
-                    End While
-                    lines.Add(word.Substring(0, n))
-                    word = word.Substring(n)
-                End While
-                current = word
-            Next
-            lines.Add(current)
-            Return lines.ToArray()
+            Return TextWrap.Lines(text, width, Function(part) TextWidth(g, font, part)).ToArray()
         End Function
 
         ''' <summary>Draws the lines one below the other from y; returns the Y below them.</summary>
