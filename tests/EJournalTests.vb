@@ -1,5 +1,4 @@
 Imports System.IO
-Imports FrontUtil
 
 ''' <summary>Reprint of the whole transaction, void and cancel receipts, and the EJournal, on the sale of data/sale.sql.</summary>
 Public Class EJournalTests
@@ -7,7 +6,6 @@ Public Class EJournalTests
 
     Public Sub New()
         Seed(Conn, "sale.sql")
-        clsUtilData.POSStaffData = New StaffData With {.szStaffCode = "S007", .szStaffFirstName = "Anong"}
         SetProgramProperty(73, 1)
     End Sub
 

@@ -32,6 +32,7 @@ Public MustInherit Class JobTestBase
         clsUtilData.POSPrintShortReceiptType = PrintShortReceiptType.NoPrintReceipt
         clsUtilData.POSPrintReceiptFromOPOS = False
         clsUtilData.POSPTTProperty = New LoyaltyFeatureProperty
+        clsUtilData.POSStaffData = New StaffData With {.szStaffCode = "S007", .szStaffFirstName = "Anong"}
 
         Receipt = New POSReceipt(New CDBUtil, Conn)
     End Sub

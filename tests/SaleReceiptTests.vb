@@ -7,7 +7,6 @@ Public Class SaleReceiptTests
 
     Public Sub New()
         Seed(Conn, "sale.sql")
-        clsUtilData.POSStaffData = New StaffData With {.szStaffCode = "S007", .szStaffFirstName = "Anong"}
     End Sub
 
     Private Shared Function SaleTransaction() As Data_TransactionDetail
