@@ -9,7 +9,7 @@ Friend Class ClassGlobalVariable
 
     Public POSDBUtil As CDBUtil
     Public POSConn As MySqlConnection
-    Public receiptFormat As ReceiptFormat_Data = New ReceiptFormat_Data
+    Public receiptFormat As ReceiptFormat_Data
     Public POSCustomerData As POSTypeClass.CustomerDetail_Data = New POSTypeClass.CustomerDetail_Data
     Public ForMalayformat As Boolean
     Public printStockOnlyType As Integer
@@ -18,6 +18,9 @@ Friend Class ClassGlobalVariable
     Sub New(dbUtil As CDBUtil, conn As MySqlConnection)
         POSDBUtil = dbUtil
         POSConn = conn
+        ' The shop's stored receipt-format string; without one every option keeps its default.
+        receiptFormat = ReceiptFormat_Data.SetReceiptFormatPropertyForPrint(pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyTextValue(
+            FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.ReceiptFormatSetting, ""))
     End Sub
 
 End Class

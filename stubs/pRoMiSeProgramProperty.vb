@@ -61,6 +61,8 @@ Namespace pRoMiSeProgramProperty
         ExtractMemberTextFileSetting = 82
         PrintQRSurveyInBill = 138
         PrintDeliveryAddressAtFooter = 1063
+        ' The stand-in's own number for the shop's receipt-format string; no other property uses it.
+        ReceiptFormatSetting = 2001
     End Enum
 
 End Namespace

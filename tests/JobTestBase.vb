@@ -43,8 +43,8 @@ Public MustInherit Class JobTestBase
     End Function
 
     ''' <summary>Sets a program property as the POS program loads it (program 0, the common one).</summary>
-    Protected Shared Sub SetProgramProperty(propertyID As Integer, value As Integer)
-        CType(clsUtilData.POSProgramPropertyList, DataTable).Rows.Add(propertyID, 0, value, "")
+    Protected Shared Sub SetProgramProperty(propertyID As Integer, value As Integer, Optional textValue As String = "")
+        CType(clsUtilData.POSProgramPropertyList, DataTable).Rows.Add(propertyID, 0, value, textValue)
     End Sub
 
     Protected Sub Execute(sql As String)

@@ -30,8 +30,10 @@ Public Class SaleReceiptTests
         Return result
     End Function
 
-    Private Function PrintSale(noCopy As Integer, Optional payment As Data_PaymentResult = Nothing, Optional copyPrinters As String() = Nothing) As List(Of KeyValuePair(Of String, String))
-        Return PrintedDocuments(Sub() Receipt.PrintTransactionRceipt(SaleTransaction(), noCopy, If(payment, CashPayment()), "", 2, #12/15/2026#, 1,
+    Private Function PrintSale(noCopy As Integer, Optional payment As Data_PaymentResult = Nothing, Optional copyPrinters As String() = Nothing,
+                               Optional receipt As POSReceipt = Nothing) As List(Of KeyValuePair(Of String, String))
+        Dim printer = If(receipt, Me.Receipt)
+        Return PrintedDocuments(Sub() printer.PrintTransactionRceipt(SaleTransaction(), noCopy, If(payment, CashPayment()), "", 2, #12/15/2026#, 1,
                                                                       If(copyPrinters, New String() {}), SaleTransaction()))
     End Function
 
@@ -42,6 +44,18 @@ Public Class SaleReceiptTests
         AssertInOrder(docs(0).Value, "Blue Lotus Cafe", "Tax ID 0105551234567", "INV2612/000015", "S007 Anong", "No Customer : 2",
                       "Latte", "2", "120.00", "Espresso", "1", "50.00", "Croissant", "1", "45.00", "-10.00", "205.00",
                       "Cash 500.00", "295.00", "VATable", "191.59", "VAT 7%", "13.41", "Thank you, come again", "Printed on POS-1")
+    End Sub
+
+    <Fact>
+    Public Sub ShopReceiptFormatLeavesOutTheStaffCodeAndPrintsTheClosingComputer()
+        Dim defaultText = Assert.Single(PrintSale(1)).Value
+        Assert.Contains("CASHIER : S007 Anong", defaultText)
+        Assert.DoesNotContain("POS:", defaultText)
+
+        SetProgramProperty(pRoMiSeProgramProperty.ProgramPropertyEnum.ReceiptFormatSetting, 0, "0,1,0,0,0,0,0,0,0,1")
+        Dim formatted = Assert.Single(PrintSale(1, receipt:=New POSReceipt(New POSMySQL.POSControl.CDBUtil, Conn))).Value
+        AssertInOrder(formatted, "CASHIER : Anong", "POS: POS-1")
+        Assert.DoesNotContain("S007", formatted)
     End Sub
 
     <Fact>
