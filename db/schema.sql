@@ -238,7 +238,7 @@ CREATE TABLE CreditCardType (CCTypeID int NOT NULL PRIMARY KEY, CreditCardType v
 CREATE TABLE PayByVoucher (
     TransactionID int NOT NULL, ComputerID int NOT NULL, TypeID int NOT NULL DEFAULT 5, VoucherTypeID int NOT NULL DEFAULT 0,
     OriginalAmount decimal(18,4) NOT NULL DEFAULT 0, UsedAmount decimal(18,4) NOT NULL DEFAULT 0, VoucherID int NOT NULL DEFAULT 0,
-    CouponVoucherNo varchar(50) NOT NULL DEFAULT '', ReferenceNo varchar(50) NULL, ReuseCoupon tinyint NOT NULL DEFAULT 0,
+    CouponVoucherNo varchar(50) NULL, ReferenceNo varchar(50) NULL,
     AuthorizeStaffID int NOT NULL DEFAULT 0, AuthorizeReason varchar(255) NULL
 ) ENGINE=InnoDB DEFAULT CHARSET=utf8mb4;
 CREATE TABLE PayByVoucherFront LIKE PayByVoucher;

@@ -165,7 +165,8 @@ Partial Module POSPrintReceiptModule
 
         If otherCashChange <> 0 Then
             tempOtherPrice = POSLanguageFunction.GetLanguageText(24, 50, "Change :")
-            tempOtherPrice2 = Format(cashChange, clsUtilData.StringFormat_Price)
+            tempOtherPrice2 = Format(otherCashChange, clsUtilData.StringFormat_Price)
+            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, tempOtherPrice, "", tempOtherPrice2))
         End If
         arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(7, 5, "", "", ""))
     End Sub

@@ -275,7 +275,7 @@ Partial Module POSPrintReceiptModule
         pdocReceiptInvoice.PrinterSettings.PrinterName = printerName
         If pdocReceiptInvoice.PrinterSettings.IsValid = False Then
             messageText = GetLanguageText(24, 139, "Program can not connect to printer :") & " " & printerName & " " & GetLanguageText(24, 140, "Program will print to receipt's printer.")
-            POSAuthorizeAndMessageModule.POSFrontAuthorizeAndMessage.MessageDialog(messageText, GetLanguageText(24, 138, "Printer Not Found"), MessageBoxIcon.None)
+            POSAuthorizeAndMessageModule.POSFrontAuthorizeAndMessage.MessageDialog(messageText, GetLanguageText(24, 137, "Printer Not Found"), MessageBoxIcon.None)
             printerName = ""
             ' The document goes back to the normal receipt printer, and the caller gets "" to
             ' use it. On success, the document stays pointed at the other printer.

@@ -175,7 +175,7 @@ Partial Module POSPrintReceiptModule
                                 currentYPosition = PritUtilNET.NextLine(e.Graphics, currentFont, currentYPosition, POSReceiptNextNoLine)
                             End If
                         Case 18 ' 2 column but right not cut off ( cut off  at next page )
-                            currentYPosition = PritUtilNET.PrintLeftRightAcrossPage(e.Graphics, currentFont, currentPrintOrderData.LeftText, currentPrintOrderData.RightText, leftPosition, rightPosition, currentYPosition, Brushes.Black, 0, CBool(POSReceiptNextNoLine))
+                            currentYPosition = PritUtilNET.PrintLeftRightAcrossPage(e.Graphics, currentFont, currentPrintOrderData.LeftText, currentPrintOrderData.RightText, leftPosition, rightPosition, currentYPosition, Brushes.Black, 0, POSReceiptNextNoLine)
                         Case 16
                             currentYPosition = PritUtilNET.PrintLeftRightMiddle(e.Graphics, currentFont, currentPrintOrderData.LeftText, currentPrintOrderData.RightText, leftPosition, rightPosition, currentYPosition, Brushes.Black, 0, POSReceiptNextNoLine)
                         Case 6 'FesshLine
@@ -242,8 +242,10 @@ Partial Module POSPrintReceiptModule
                                 imageWidth = leftPosition + (rightPosition - leftPosition - imageWidth) / 2
                                 If imageWidth < leftPosition Then imageWidth = leftPosition
                                 currentYPosition = PritUtilNET.PrintImage(e.Graphics, imageWidth, rightPosition, currentYPosition, currentYPosition + 15, qrBitMapImage)
+                                qrBitMapImage.Dispose()
                                 currentYPosition = PritUtilNET.NextLine(e.Graphics, currentFont, currentYPosition, POSReceiptNextNoLine)
                             Catch ex As Exception
+                                WriteDataToLogFile("Print QRCode Failed : " & ex.ToString)
                             End Try
                         Case 14 'Barcode
                             Try
@@ -254,6 +256,7 @@ Partial Module POSPrintReceiptModule
                                 ' Width is checked against the full margin width only once; if the
                                 ' TIFF variant is still wider, it is printed anyway.
                                 If imageWidth > pageWidth Then
+                                    barCodeImage.Dispose()
                                     barCodeImage = GetImageTiffBarCodeFromText(currentPrintOrderData.LeftText)
                                     imageWidth = ConvertImageWidthFromPixelToMillimeter(barCodeImage)
                                 End If
@@ -265,6 +268,7 @@ Partial Module POSPrintReceiptModule
                                 imageWidth = leftMarginPosition + (rightMarginPosition - leftMarginPosition - imageWidth) / 2
                                 If imageWidth < leftPosition Then imageWidth = leftPosition
                                 currentYPosition = PritUtilNET.PrintImage(e.Graphics, imageWidth, rightPosition, currentYPosition, currentYPosition + 15, barCodeImage)
+                                barCodeImage.Dispose()
                                 currentYPosition = PritUtilNET.NextLine(e.Graphics, currentFont, currentYPosition, POSReceiptNextNoLine)
                             Catch ex As Exception
                                 ' Barcode failures are logged and the row is skipped; the rest of

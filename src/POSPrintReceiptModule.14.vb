@@ -169,12 +169,14 @@ Partial Module POSPrintReceiptModule
         ' PaperWidth 270 give a right edge of 280.
         rightMargin = leftMargin + clsUtilData.POSReceiptPrinter.PaperWidth
 
-        For jLoop = 0 To splitText.Length - 1
-            splitPRText = PrintUtilNET.PritUtilNET.TextArrayForMultilpleLine(pdocReceiptInvoice.PrinterSettings.CreateMeasurementGraphics, clsUtilData.POSReceiptProductAndPaymentFont, splitText(jLoop), leftMargin, rightMargin)
-            For lineNo = 0 To splitPRText.Length - 1
-                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(3, 5, "", splitPRText(lineNo), ""))
+        Using measureGraphics As Graphics = pdocReceiptInvoice.PrinterSettings.CreateMeasurementGraphics
+            For jLoop = 0 To splitText.Length - 1
+                splitPRText = PrintUtilNET.PritUtilNET.TextArrayForMultilpleLine(measureGraphics, clsUtilData.POSReceiptProductAndPaymentFont, splitText(jLoop), leftMargin, rightMargin)
+                For lineNo = 0 To splitPRText.Length - 1
+                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(3, 5, "", splitPRText(lineNo), ""))
+                Next
             Next
-        Next
+        End Using
     End Sub
 
     ''' <summary>

@@ -193,7 +193,7 @@ Partial Module POSPrintReceiptModule
 
 				Select Case clsVariable.receiptFormat.PrintNoCustomer
 					Case ReceiptFormat_Data.PrintCustomerNoType.PrintCustomerNoAtRightSide
-						txtModeType = POSLanguageFunction.GetLanguageText(24, 16, "No Customer") & ": " & noCustomer & malayPax
+						txtModeType = If(noCustomer <> -1, POSLanguageFunction.GetLanguageText(24, 16, "No Customer") & ": " & noCustomer & malayPax, "")
 						arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(18, 6, POSLanguageFunction.GetLanguageText(24, 15, "TABLE") & " " & txtLine, "", txtModeType))
 					Case Else
 						arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 6, POSLanguageFunction.GetLanguageText(24, 15, "TABLE") & " " & txtLine))
@@ -240,7 +240,7 @@ Partial Module POSPrintReceiptModule
 
 				arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 4, txtLine))
 
-				If memberID < 0 Then
+				If memberID < 0 OrElse dt.Rows.Count = 0 Then
 					txtLine = "Ponta Member"
 				Else
 					txtLine = dt.Rows(0)("MemberFirstName") & " " & dt.Rows(0)("MemberLastName")
@@ -310,9 +310,9 @@ Partial Module POSPrintReceiptModule
 
 		If memberID <> 0 And clsUtilData.POSMembershipFeature = MembershipFeatureType.MemberGroup Then
 
-			txtLine = POSLanguageFunction.GetLanguageText(24, 167, "Tier :") & " " & POSMemberStaff.GetMemberGroupNameFromMemberID(clsVariable.POSDBUtil, clsVariable.POSConn, memberID)
+			txtLine = POSMemberStaff.GetMemberGroupNameFromMemberID(clsVariable.POSDBUtil, clsVariable.POSConn, memberID)
 			If txtLine <> "" Then
-				arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 4, txtLine))
+				arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 4, POSLanguageFunction.GetLanguageText(24, 167, "Tier :") & " " & txtLine))
 			End If
 		End If
 

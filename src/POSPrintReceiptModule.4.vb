@@ -66,16 +66,16 @@ Partial Module POSPrintReceiptModule
             If dtVoucherCoupon.Rows(i)("RequireReferenceNo") <> 0 Then
                 If IsDBNull(dtVoucherCoupon.Rows(i)("ReferenceNo")) Then dtVoucherCoupon.Rows(i)("ReferenceNo") = ""
                 dtVoucherCoupon.Rows(i)("DisplayNo") = dtVoucherCoupon.Rows(i)("ReferenceNo")
-            ElseIf dtVoucherCoupon.Rows(i)("ReuseCoupon") <> 1 Then
+            ElseIf isReuseCoupon <> 1 Then
                 Try
-                    ' If CouponVoucherNo cannot be read, DisplayNo is left empty and the
-                    ' header-based number below is built instead.
+                    ' If CouponVoucherNo cannot be read or is null, the header-based number
+                    ' below is built instead.
                     dtVoucherCoupon.Rows(i)("DisplayNo") = dtVoucherCoupon.Rows(i)("CouponVoucherNo")
                 Catch ex As Exception
                     dtVoucherCoupon.Rows(i)("DisplayNo") = ""
                 End Try
 
-                If dtVoucherCoupon.Rows(i)("DisplayNo") = "" Then
+                If dtVoucherCoupon.Rows(i)("DisplayNo").ToString = "" Then
                     If IsDBNull(dtVoucherCoupon.Rows(i)("VoucherHeader")) Then dtVoucherCoupon.Rows(i)("VoucherHeader") = ""
                     Dim strVoucherID As String = dtVoucherCoupon.Rows(i)("VoucherID")
                     ' VoucherID is left-padded with zeros to at least six characters; for example,

@@ -81,7 +81,7 @@ Partial Module POSPrintReceiptModule
                 End If
                 strTextOut = FrontUtil.POSLanguageFunction.GetLanguageText(24, 22, "Tel. :") & " " & Trim(strTextOut)
                 arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 4, strTextOut, "", ""))
-                strTextOut = "Street : " & dtDeliverTran.Rows(0).Item("DeliveryAddressArea")
+                strTextOut = "Street : " & If(dtDeliverTran.Columns.Contains("DeliveryAddressArea"), dtDeliverTran.Rows(0).Item("DeliveryAddressArea"), "")
                 arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 4, strTextOut, "", ""))
                 Dim strAddress As String = FrontUtil.POSLanguageFunction.GetLanguageText(24, 44, "ที่อยู่")
                 Dim strSpacing As String = ""
@@ -102,7 +102,7 @@ Partial Module POSPrintReceiptModule
                 Try
                     strTextOut = dtDeliverTran.Rows(0).Item("DeliveryAddressName")
                 Catch ex As Exception
-
+                    strTextOut = ""
                 End Try
                 If strTextOut <> "" Then
                     strTextOut = strSpacing & strTextOut

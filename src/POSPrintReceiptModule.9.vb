@@ -177,7 +177,7 @@ Partial Module POSPrintReceiptModule
 
                     ReDim Preserve indexForPayByCurrencyID(indexForPayByCurrencyID.Length)
                     indexForPayByCurrencyID(indexForPayByCurrencyID.Length - 1) = indexList
-                    currencyName = clsUtilData.Currency_DisplayCurrencyPriceString(payment.FromCurrencyPrice, dtCurrencyDetail, dtCurrencyDetail.Rows(0)) & " " & currencyName
+                    If dtCurrencyDetail.Rows.Count <> 0 Then currencyName = clsUtilData.Currency_DisplayCurrencyPriceString(payment.FromCurrencyPrice, dtCurrencyDetail, dtCurrencyDetail.Rows(0)) & " " & currencyName
 
                     ' The right-hand amount is always in main currency. The foreign amount
                     ' appears only in the label text.
@@ -411,7 +411,7 @@ Partial Module POSPrintReceiptModule
 
                 Case Else
 
-                    strPrintMemberCode &= memberCode.Chars(indexPos)
+                    strPrintMemberCode &= Trim(memberCode).Chars(indexPos)
 
             End Select
 
@@ -441,8 +441,9 @@ Partial Module POSPrintReceiptModule
         printTextInOnelineStr = POSLanguageFunction.GetLanguageText(24, 102, "Wireless Internet Access")
         arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printTextInOnelineStr, "", "", True))
 
-        ' One voucher block is printed per account, reading rows 0 to noPrintAccount - 1.
-        For indexFor As Integer = 0 To noPrintAccount - 1
+        ' One voucher block is printed per account, reading rows 0 to noPrintAccount - 1, or
+        ' as many rows as came back when there are fewer.
+        For indexFor As Integer = 0 To Math.Min(noPrintAccount, dtWirelessInfo.Rows.Count) - 1
 
             '-- Add User Name --
             printTextInOnelineStr = POSLanguageFunction.GetLanguageText(24, 103, "Username :") & " " & dtWirelessInfo.Rows(indexFor).Item("UserName")
@@ -461,9 +462,9 @@ Partial Module POSPrintReceiptModule
             End If
 
             printTextInOnelineStr = POSLanguageFunction.GetLanguageText(24, 106, "ExpireTime :") & " "
-            If IsDBNull(dtWirelessInfo.Rows(0).Item("ExpireDateTime")) = False Then
+            If IsDBNull(dtWirelessInfo.Rows(indexFor).Item("ExpireDateTime")) = False Then
 
-                printTextInOnelineStr &= FormatDateTimeForDisplay(dtWirelessInfo.Rows(0).Item("ExpireDateTime"), clsUtilData.StringFormat_PrintReceiptDateTime, clsUtilData.CurrentCultureString)
+                printTextInOnelineStr &= FormatDateTimeForDisplay(dtWirelessInfo.Rows(indexFor).Item("ExpireDateTime"), clsUtilData.StringFormat_PrintReceiptDateTime, clsUtilData.CurrentCultureString)
 
             Else
                 ' Without an expiry in the data, the sale date plus one day is printed, as a
@@ -481,7 +482,7 @@ Partial Module POSPrintReceiptModule
         ' Each account is linked to the sale with a sequence number starting at 1. All links
         ' are written in one serializable transaction.
         Try
-            For indexFor As Integer = 0 To noPrintAccount - 1
+            For indexFor As Integer = 0 To Math.Min(noPrintAccount, dtWirelessInfo.Rows.Count) - 1
                 PrintReceiptMySQL.InsertNewTransactionUserNamePassword(clsVariable.POSDBUtil, clsVariable.POSConn, sqlTrans, transID, transComID, indexFor + 1, dtWirelessInfo.Rows(indexFor).Item("WirelessID"))
             Next
             sqlTrans.Commit()

@@ -200,6 +200,8 @@ Partial Module POSPrintReceiptModule
 
     Friend Sub RemoveReceiptCopyNoAtFirstLineIntoDataTable()
         arrayPOSReceiptData.RemoveAt(0)
+        If startQRSurveyIndex <> -1 Then startQRSurveyIndex = startQRSurveyIndex - 1
+        If endQRSurveyIndex <> -1 Then endQRSurveyIndex = endQRSurveyIndex - 1
     End Sub
 
 

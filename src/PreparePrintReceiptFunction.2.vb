@@ -691,7 +691,6 @@ Partial Module PreparePrintReceiptFunction
                                     paymentNote_Normal = paymentDetailIndex.ChequeNumber
                                 Case 5, 7, 6
                                     paymentPaidBy_Normal = paymentDetailIndex.PaidBy
-                                    If paymentDetailIndex.IsDisplayCashChange = True Then cashChangePayment_Normal = cashChangePayment_Normal + paymentDetailIndex.CashChange
                                 Case 1100
                                     paymentPaidBy_Normal = paymentDetailIndex.PTTLoyaltyCardNo
                                 Case 9

@@ -380,17 +380,18 @@ Partial Class PrintReceiptMySQL
             If getDataFromTempTable = False Then
                 ' While MySQL table locks are held, this session may use only the tables
                 ' listed, and a table used under an alias must be locked under that same
-                ' alias. That is why ProductPaymentAndDiscount is listed twice: bare for the
-                ' Insert target and as pad for the later select. Any table or alias added to
-                ' the statements run before UnLock must be added here, in both branches.
+                ' alias. That is why ProductPaymentAndDiscount and CurrentOrder are listed
+                ' twice: bare for the Insert and Update targets, and as pad and co for the
+                ' selects. Any table or alias added to the statements run before UnLock must be
+                ' added here, in both branches.
                 sql = "Lock Table OrderDiscountDetail odd WRITE, OrderDetailANDDiscount" & posComID & " od WRITE, " & _
                     " ProductPaymentAndDiscount" & posComID & " WRITE, " & _
-                    " ProductPaymentAndDiscount" & posComID & " pad WRITE, CurrentOrder" & posComID & " co WRITE, " & _
+                    " ProductPaymentAndDiscount" & posComID & " pad WRITE, CurrentOrder" & posComID & " WRITE, CurrentOrder" & posComID & " co WRITE, " & _
                     " Products p WRITE, ProductDept pd WRITE, SaleMode s WRITE "
             Else
                 sql = "Lock Table OrderDetailPriceCalculateTemp odpc WRITE, OrderDetailANDDiscount" & posComID & " od WRITE, " & _
                     " ProductPaymentAndDiscount" & posComID & " WRITE, " & _
-                    " ProductPaymentAndDiscount" & posComID & " pad WRITE, CurrentOrder" & posComID & " co WRITE, " & _
+                    " ProductPaymentAndDiscount" & posComID & " pad WRITE, CurrentOrder" & posComID & " WRITE, CurrentOrder" & posComID & " co WRITE, " & _
                     " Products p WRITE, ProductDept pd WRITE, SaleMode s WRITE "
             End If
             If printFlexProductInBill = 1 Then

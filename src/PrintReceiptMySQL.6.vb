@@ -81,23 +81,21 @@ Partial Class PrintReceiptMySQL
         'Some command need data from OrderDetail and some need data from OrderDetailFront but the order of field is the same
         If useLockTable Then
 
-            ' Deposit mode reads DepositOrderDetail, so it has to be added to the lock list. Under
-            ' MySQL LOCK TABLES, every table used while locked must be listed, and each alias
-            ' separately; that is why CurrentOrder is locked both bare and as "co".
+            ' Deposit mode reads the deposit tables instead, as od and dod. Under MySQL LOCK
+            ' TABLES, every table used while locked must be listed, and each alias separately;
+            ' that is why CurrentOrder is locked both bare and as "co".
             If saleMode = 4 Then
-                strSaleDateTime = ", DepositOrderDetail "
-            Else
-                strSaleDateTime = ""
-            End If
-
-            If (Not getDataFromTempTable) Then
+                lockStr = "Lock Table DepositOrderDetail od WRITE, DepositOrderDetail dod WRITE, DepositOrderProductLinkDetail osp WRITE, " & _
+                           " Products p WRITE, CurrentOrder" & posComID & " WRITE, CurrentOrder" & posComID & " co WRITE, " & _
+                           " DepositOrderCommentDetailLink WRITE, SaleMode s WRITE; "
+            ElseIf (Not getDataFromTempTable) Then
                 lockStr = "Lock Table OrderDetail od WRITE, OrderSpaProductSetLinkDetail osp WRITE, OrderProductLinkDetail op WRITE, " & _
                            " Products p WRITE, CurrentOrder" & posComID & " WRITE, CurrentOrder" & posComID & " co WRITE, " & _
-                           " OrderDiscountDetail odd WRITE, OrderCommentLinkFront WRITE" & strSaleDateTime & "; "
+                           " OrderDiscountDetail odd WRITE, OrderCommentWithPriceDetail WRITE, SaleMode s WRITE; "
             Else
-                lockStr = "Lock Table OrderDetailFront od WRITE, OrderProductSetLinkDetailFront osp WRITE, " & _
+                lockStr = "Lock Table OrderDetailFront od WRITE, OrderProductSetLinkDetailFront osp WRITE, OrderProductLinkDetail op WRITE, " & _
                 " Products p WRITE, CurrentOrder" & posComID & " WRITE, CurrentOrder" & posComID & " co WRITE, " & _
-                " OrderDetailPriceCalculateTemp odpc WRITE, OrderCommentWithPriceDetail WRITE" & strSaleDateTime & "; "
+                " OrderDetailPriceCalculateTemp odpc WRITE, OrderCommentLinkFront WRITE, SaleMode s WRITE; "
             End If
             dbUtil.sqlExecute(lockStr, objCnn)
         End If

@@ -294,7 +294,7 @@ Partial Class PrintReceiptMySQL
                  "PComponentGroup pg, ProductComponent pc Where od.ProductID = pg.ProductID AND " & _
                  "od.SaleMode = pg.SaleMode AND  pg.StartDate <= " & strSaleDate & " AND " & _
                  "(pg.EndDate Is NULL OR pg.EndDate >=" & strSaleDate & ") AND " & _
-                 " pg.PGroupID = pc.PGroupID AND pg.SaleMode = pc.SaleMode AND pg.PGroupID = pc.PGroupID AND od.ProductSettype NOT IN (1,-2) Group by od.OrderDetailID, pc.MaterialID "
+                 " pg.PGroupID = pc.PGroupID AND pg.SaleMode = pc.SaleMode AND pg.ProductID = pc.ProductID AND od.ProductSet NOT IN (1,-2) Group by od.OrderDetailID, pc.MaterialID "
         dbUtil.sqlExecute(sqlCmd, objCnn)
         ' Unselected components are inserted as negated totals per order line and material.
         ' They sit as separate rows beside the recipe amounts. Only lines with status 1 or 5
@@ -303,7 +303,7 @@ Partial Class PrintReceiptMySQL
                   "MaterialID, MaterialAmount) Select od.OrderDetailID, ou.MaterialID, " & _
                   "- Sum(ou.MaterialAmount) From " & tbname & " od, OrderUnSelectComponent ou Where " & _
                   "od.OrderDetailID = ou.OrderDetailID AND od.TransactionID = ou.TransactionID AND " & _
-                  " od.ComputerID = ou.ComputerID AND od.OrderStatusID IN (" & strOrderStatus & ") Group by od.OrderDetailID, ou.MaterialID "
+                  " od.ComputerID = ou.ComputerID AND od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND od.OrderStatusID IN (" & strOrderStatus & ") Group by od.OrderDetailID, ou.MaterialID "
         dbUtil.sqlExecute(sqlCmd, objCnn)
 
 

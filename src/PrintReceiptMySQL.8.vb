@@ -71,7 +71,6 @@ Partial Class PrintReceiptMySQL
                 & " From " & tableName & " od INNER JOIN Export_Sale_OrderPromotionDiscountDetail es ON od.TransactionID = es.TransactionID AND " _
                 & " od.ComputerID = es.ComputerID AND od.OrderDetailID = es.OrderDetailID AND od.TypeID = es.TypeID AND od.PriceGroupID = es.PriceGroupID " _
                 & " LEFT OUTER JOIN PromotionPriceGroup pg ON od.PriceGroupID = pg.PriceGroupID " _
-                & " LEFT OUTER JOIN PromotionLevels pl ON pl.SubPriceGroupID = pg.PriceGroupID" _
                 & " Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " Order By OrderDetailID, CalculateOrder, DiscountNo "
 
 

@@ -79,7 +79,7 @@ Partial Friend Class PrintReceiptMySQL
         ' updateDate is spliced in without quotes, so it must already be a quoted literal or an
         ' SQL expression.
         sql = "Update EPrintReceiptTransactionDetail Set IsCancelForCreateFullTax = " & isCancelForCreateFullTax & ", UpdateDate = " & updateDate & " Where TransactionID = " & transID & " AND ComputerID = " & transComID
-        dbUtil.sqlExecute(sql, objCnn)
+        Return dbUtil.sqlExecute(sql, objCnn)
     End Function
     Public Shared Function GetQRSurveyConfig(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal shopID As Integer) As DataTable
         Dim sql As String = "Select c.* From QRSurvey_ConfigSetting c, QRSurvey_ShopLink s Where c.SettingID = s.SettingID AND s.ProductLevelID = " & shopID & " "
@@ -164,13 +164,12 @@ Partial Friend Class PrintReceiptMySQL
     Public Shared Function SetTransactionVATWhenPrintBillDetailForCalculateExportData(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, ByVal transVATable As Decimal, ByVal transVAT As Decimal, ByVal discount As Decimal, ByVal salePrice As Decimal, ByVal totalAmount As Decimal, ByVal vatPercent As Decimal, ByVal serviceChargePercent As Decimal) As Integer
         Dim sql As String
 
-        ' Decimals are joined into the text with the current culture's format, so this needs a
-        ' culture whose decimal separator is a dot. ReceiptPayPrice is given the same value as
-        ' ReceiptSalePrice.
-        sql = "Update OrderTransactionFront Set TransactionVAT = " & transVAT & ", TransactionVATAble = " & transVATable & ", ReceiptDiscount = " & discount & ", " & _
-            "ReceiptSalePrice = " & salePrice & ", ReceiptPayPrice = " & salePrice & ", ReceiptTotalAmount = " & totalAmount & ", VATPercent = " & vatPercent & ", ServiceChargePercent = " & serviceChargePercent & " " & _
+        ' Decimals are joined into the text with Str, which always writes a dot as the decimal
+        ' separator. ReceiptPayPrice is given the same value as ReceiptSalePrice.
+        sql = "Update OrderTransactionFront Set TransactionVAT = " & Str(transVAT) & ", TransactionVATAble = " & Str(transVATable) & ", ReceiptDiscount = " & Str(discount) & ", " & _
+            "ReceiptSalePrice = " & Str(salePrice) & ", ReceiptPayPrice = " & Str(salePrice) & ", ReceiptTotalAmount = " & Str(totalAmount) & ", VATPercent = " & Str(vatPercent) & ", ServiceChargePercent = " & Str(serviceChargePercent) & " " & _
             "Where TransactionID = " & transID & " AND ComputerID = " & transComID
-        dbUtil.sqlExecute(sql, objCnn)
+        Return dbUtil.sqlExecute(sql, objCnn)
     End Function
     Public Shared Function GetPromotionNameInExportSaleOrderPromotionDetailForDisplaySummary(ByVal dbUtil As CDBUtil, ByVal objCnn As MySql.Data.MySqlClient.MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, ByVal groupOfOrderID As String, ByVal isTempTable As Boolean, ByVal printReceiptForm As ReceiptFormat_Data.ReceiptPrintFormType) As DataTable
         Dim field As String
@@ -199,13 +198,12 @@ Partial Friend Class PrintReceiptMySQL
 
         ' The first subquery also groups by OtherPercentDiscount and CalculateOrder, so one price
         ' group and type can give several rows that each carry the same export totals. The inner
-        ' join drops promotions with no export row, and each PromotionLevels row that matches the
-        ' price group adds another copy of the row.
+        ' join drops promotions with no export row.
         Dim sql As String = "Select pp.PromotionPriceName, opd.PriceGroupID, opd.TypeID, opd.OtherPercentDiscount, opd.CalculateOrder,  pp.AmountType, " & field & " as DiscountPrice, pp.TypeID as PromoTypeID,  es.Sale_DiscountPriceBeforeVAT, es.Sale_DiscountPriceVAT, es.Sale_DiscountPrice " & _
             "From (Select opd.PriceGroupID, opd.TypeID, opd.OtherPercentDiscount, opd.CalculateOrder, Sum(opd.DiscountPrice) as DiscountPrice  From " & tableName & " opd Where opd.TransactionID = " & transID & " AND opd.ComputerID = " & transComID & condition & " Group By opd.TypeID, opd.OtherPercentDiscount, opd.CalculateOrder, opd.PriceGroupID) opd " & _
             "INNER JOIN  (Select opd.PriceGroupID, opd.TypeID, Sum(opd.DiscountPriceBeforeVAT) as Sale_DiscountPriceBeforeVAT,  Sum(opd.DiscountPriceVAT) as Sale_DiscountPriceVAT, Sum(opd.DiscountPrice) as Sale_DiscountPrice From Export_Sale_OrderPromotionDiscountDetail opd Where opd.TransactionID = " & transID & " AND opd.ComputerID = " & transComID & condition & " Group By opd.TypeID, opd.PriceGroupID) es " & _
             "ON opd.PriceGroupID = es.PriceGroupID AND opd.TypeID = es.TypeID  LEFT OUTER JOIN PromotionPriceGroup pp " & _
-            "ON opd.PriceGroupID = pp.PriceGroupID  LEFT OUTER JOIN PromotionLevels pl ON pl.SubPriceGroupID = pp.PriceGroupID Order by opd.CalculateOrder, opd.OtherPercentDiscount "
+            "ON opd.PriceGroupID = pp.PriceGroupID Order by opd.CalculateOrder, opd.OtherPercentDiscount "
 
         Return dbUtil.List(sql, objCnn)
     End Function

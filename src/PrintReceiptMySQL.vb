@@ -118,7 +118,7 @@ Partial Friend Class PrintReceiptMySQL
         Else
             ' Only groups of the requested ProductNewGroupType are listed. A line whose department
             ' has no mapping to such a group goes to the second 'Other' part instead of being
-            ' dropped.
+            ' dropped; that part returns no row when every line is mapped.
             sql = "Select pn.ProductNewGroupID as ProductGroupID, pn.ProductNewGroupName as ProductGroupName, " & _
                     " pn.ProductNewGroupOrdering as ProductGroupOrdering, Sum(cs.Amount) as Amount, " & _
                     " Sum(cs.TotalPrice) as TotalPrice, Sum(cs.SalePrice) as SalePrice From CurrentProductGroupSummary" & posComID & " cs " & _
@@ -133,9 +133,8 @@ Partial Friend Class PrintReceiptMySQL
                     "From CurrentProductGroupSummary" & posComID & " cs " & _
                     "INNER JOIN Products p ON cs.ProductID = p.ProductID " & _
                     " INNER JOIN ProductDept pd On p.ProductDeptID = pd.ProductDeptID " & _
-                    " LEFT OUTER JOIN ProductNewGroupMapping pg ON pd.ProductDeptCode = pg.ProductDeptCode " & _
-                    " LEFT OUTER JOIN ProductNewGroup pn ON pg.ProductNewGroupID = pn.ProductNewGroupID AND pn.ProductNewGroupType = " & forProductNewGroupType & _
-                    " Where pn.ProductNewGroupID IS NULL " & _
+                    " LEFT OUTER JOIN (ProductNewGroupMapping pg INNER JOIN ProductNewGroup pn ON pg.ProductNewGroupID = pn.ProductNewGroupID AND pn.ProductNewGroupType = " & forProductNewGroupType & _
+                    ") ON pd.ProductDeptCode = pg.ProductDeptCode Where pn.ProductNewGroupID IS NULL Group by pn.ProductNewGroupID " & _
                     " UNION Select -99 as ProductGroupID, 'Other' as ProductGroupName, 50000 as ProductGroupOrdering, " & _
                     " Sum(cs.Amount) as Amount , Sum(cs.TotalPrice) as TotalPrice, Sum(cs.SalePrice) as SalePrice " & _
                     "From CurrentProductGroupSummary" & posComID & " cs " & _

@@ -25,6 +25,22 @@ Public Class BillTests
     End Sub
 
     <Fact>
+    Public Sub GuestCountAtTheRightOfTheTableLineKeepsTheNextLinesBelowAndIsLeftOutWhenSuppressed()
+        SetProgramProperty(pRoMiSeProgramProperty.ProgramPropertyEnum.ReceiptFormatSetting, 0, "4")
+        FrontUtil.clsUtilData.POSCurrentInterface = ShopType.ForThemeTwo
+        Dim rightSide As New POSReceipt(New POSMySQL.POSControl.CDBUtil, Conn)
+        Dim text = Assert.Single(PrintedDocuments(Sub() rightSide.PrintBillDetail(OpenTransaction(), 1, "T5", 3, 2, "S009", "Boon", #12/15/2026#, 1))).Value
+        Dim lines = text.Split(ControlChars.Lf).Where(Function(l) l.Trim() <> "").Select(Function(l) l.Trim()).ToList()
+        Dim tableLine = lines.FindIndex(Function(l) l.StartsWith("TABLE T5"))
+        Assert.Matches("^TABLE T5 +No Customer: 3$", lines(tableLine))
+        AssertInOrder(String.Join(vbLf, lines.Skip(tableLine)), "Latte", "Croissant", "150.00")
+
+        Dim suppressed = Assert.Single(PrintedDocuments(Sub() rightSide.PrintBillDetail(OpenTransaction(), 1, "T5", -1, 2, "S009", "Boon", #12/15/2026#, 1))).Value
+        Assert.Contains("TABLE T5", suppressed)
+        Assert.DoesNotContain("No Customer", suppressed)
+    End Sub
+
+    <Fact>
     Public Sub BillLinesComeBackWithoutPrinting()
         Dim lines As List(Of PrintReceiptOrder_Data) = Nothing
         Dim docs = PrintedDocuments(Sub() Assert.True(Receipt.RetreivePrintBillDetailList(OpenTransaction(), 1, "T5", 3, 2, "S009", "Boon", #12/15/2026#, 1, lines)))

@@ -33,6 +33,10 @@ Public MustInherit Class JobTestBase
         clsUtilData.POSPrintReceiptFromOPOS = False
         clsUtilData.POSPTTProperty = New LoyaltyFeatureProperty
         clsUtilData.POSStaffData = New StaffData With {.szStaffCode = "S007", .szStaffFirstName = "Anong"}
+        clsUtilData.POSHotspotWirelessFeature = False
+        clsUtilData.POSExchangeCurrncyFeature = False
+        clsUtilData.POSMainSystemCompany = 0
+        clsUtilData.POSCurrentInterface = ShopType.ShopWithTransaction
 
         Receipt = New POSReceipt(New CDBUtil, Conn)
     End Sub

@@ -119,6 +119,52 @@ Public Class SaleReceiptTests
         Assert.DoesNotContain("Cash", text)
     End Sub
 
+    ' A payment as the POS program hands it over, 205 paid by the pay type given.
+    Private Shared Function OnePayment(payment As PaymentDetail_Data) As Data_PaymentResult
+        Dim result As New Data_PaymentResult With {.szReceiptNo = "INV2612/000015", .iReceptDocType = 8, .dPaidTime = #12/15/2026 12:30:00 PM#}
+        payment.PayID = 1
+        payment.PayPrice = 205
+        result.arrayTransactionPayment.Add(payment)
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub VoucherWithoutItsOwnNumberIsNumberedFromItsHeader()
+        Execute("INSERT INTO VoucherDetail (VoucherTypeID, VoucherTypeName, VoucherHeader) VALUES (3, 'Gift', 'GV')")
+        Execute("INSERT INTO PayByVoucher (TransactionID, ComputerID, TypeID, VoucherTypeID, OriginalAmount, UsedAmount, VoucherID) VALUES (1001, 1, 5, 3, 100, 100, 42)")
+        AssertInOrder(Assert.Single(PrintSale(1)).Value, "Latte", "GV/000042")
+    End Sub
+
+    <Fact>
+    Public Sub ChangeOfAVoucherPaymentPrintsOnce()
+        Dim text = Assert.Single(PrintSale(1, OnePayment(New PaymentDetail_Data With {.PayTypeID = 5, .CashChange = 20, .IsDisplayCashChange = True, .PayTypeDisplayName = "Voucher"}))).Value
+        Assert.Contains("20.00", text)
+        Assert.DoesNotContain("40.00", text)
+    End Sub
+
+    <Fact>
+    Public Sub ForeignCashWithoutACurrencyRowStillPrints()
+        clsUtilData.POSExchangeCurrncyFeature = True
+        Dim text = Assert.Single(PrintSale(1, OnePayment(New PaymentDetail_Data With {.PayTypeID = 1, .FromCurrencyID = 99, .FromCurrencyPrice = 6,
+            .ExchangeRate = 34.17D, .MainCurrencyRatio = 1, .PayTypeDisplayName = "Cash"}))).Value
+        AssertInOrder(text, "Latte", "205.00", "Thank you, come again")
+    End Sub
+
+    <Fact>
+    Public Sub WirelessAccountsPrintEachWithItsOwnExpiryAsFarAsTheyLast()
+        Execute("INSERT INTO WirelessUserNamePassword (WirelessID, ProductLevelID, NoMinute, ExpireDateTime, UserName, NetPassword) VALUES " &
+                "(1, 1, 60, '2027-01-10 10:00:00', 'guest1', 'pw1'), (2, 1, 60, '2027-02-20 20:00:00', 'guest2', 'pw2')")
+        clsUtilData.POSHotspotWirelessFeature = True
+        Dim wireless As New DataTable
+        wireless.Columns.Add("MinimumPrice", GetType(Decimal))
+        wireless.Columns.Add("DefaultMinute", GetType(Integer))
+        clsUtilData.POSHotSpotWirelessProperty = wireless.Rows.Add(0, 60)
+        Dim payment = CashPayment()
+        payment.iNoPrintWirelessAccount = 3
+        AssertInOrder(Assert.Single(PrintSale(1, payment)).Value, "guest1", "10/01/2027 10:00", "guest2", "20/02/2027 20:00")
+        Assert.Equal(2, Count("SELECT COUNT(*) FROM WirelessOrderTransaction WHERE TransactionID = 1001"))
+    End Sub
+
     <Fact>
     Public Sub ReprintPrintsTheReceiptUnderItsReprintHeaderAndRecordsIt()
         SetProgramProperty(73, 1)
