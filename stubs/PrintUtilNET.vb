@@ -65,9 +65,9 @@ Namespace PrintUtilNET
             Draw(g, font, text, rightX - TextWidth(g, font, text), y, brush)
         End Sub
 
-        ''' <summary>Line advance; Math.Abs because M12:178 passes CBool(...) (True = -1) as noOfLine.</summary>
+        ''' <summary>Advance of noOfLine lines.</summary>
         Private Shared Function LineAdvance(g As Graphics, font As Font, noOfLine As Decimal) As Single
-            Return font.GetHeight(g) * Math.Abs(noOfLine)
+            Return font.GetHeight(g) * noOfLine
         End Function
 
         ''' <summary>Word wrap to width mm; words longer than a line are broken.</summary>

@@ -166,6 +166,35 @@ Public Class SaleReceiptTests
     End Sub
 
     <Fact>
+    Public Sub NewGroupSummaryCountsEachLineOnceInTheGroupOfItsType()
+        Execute("INSERT INTO ProductNewGroup (ProductNewGroupID, ProductNewGroupName, ProductNewGroupOrdering, ProductNewGroupType) VALUES " &
+                "(1, 'Hot drinks', 1, 1), (2, 'Pastry', 2, 1), (3, 'Breakfast', 3, 2)")
+        Execute("INSERT INTO ProductNewGroupMapping (ProductDeptCode, ProductNewGroupID) VALUES ('D1', 1), ('D1', 3), ('D2', 2)")
+        clsUtilData.POSMainSystemCompany = CType(5, MainSystemForCompany)
+        clsUtilData.POSShopProperty("PrintSummaryProductGroupInBill") = 1
+        Dim text = Assert.Single(PrintSale(1)).Value
+        AssertInOrder(text, "Summary", "Hot drinks", "3", "170.00", "Pastry", "1", "45.00")
+        Assert.DoesNotContain("Other", text)
+    End Sub
+
+    <Fact>
+    Public Sub DeliveryAddressWithoutAreaAndAddressNameColumnsPrintsEachLineOnce()
+        Execute("ALTER TABLE OrderTransactionDeliveryDetail DROP COLUMN DeliveryAddressArea, DROP COLUMN DeliveryAddressName")
+        Try
+            Execute("INSERT INTO OrderTransactionDeliveryDetail (TransactionID, ComputerID, DeliveryName, DeliveryAddress1, DeliveryAddress2) VALUES (1001, 1, 'Somchai', '12 Silom Road', 'Bang Rak')")
+            clsUtilData.POSMainSystemCompany = MainSystemForCompany.CydenixFoodIndustry
+            Dim trans = SaleTransaction()
+            trans.SaleMode = 3
+            Dim text = Assert.Single(PrintedDocuments(Sub() Receipt.PrintTransactionRceipt(trans, 1, CashPayment(), "", 2, #12/15/2026#, 1, New String() {}, trans))).Value
+            AssertInOrder(text, "SOMCHAI", "Street :", "12 Silom Road", "Bang Rak", "Rider :")
+            Assert.Equal(1, text.Split({"Bang Rak"}, StringSplitOptions.None).Length - 1)
+        Finally
+            Execute("ALTER TABLE OrderTransactionDeliveryDetail ADD COLUMN DeliveryAddressName varchar(100) NULL AFTER DeliveryName, " &
+                    "ADD COLUMN DeliveryAddressArea varchar(100) NULL AFTER DeliveryAddress2")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReprintPrintsTheReceiptUnderItsReprintHeaderAndRecordsIt()
         SetProgramProperty(73, 1)
         Execute("INSERT INTO HistoryOfPrintBillDetail (TransactionID, ComputerID, FrontFunctionID, PrintStaffID, PrintDateTime) VALUES (1001, 1, 5, 9, '2026-12-15 14:00:00')")
