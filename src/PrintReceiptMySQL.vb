@@ -39,7 +39,7 @@ Partial Friend Class PrintReceiptMySQL
                                 ByVal groupOfOrderDetailID As String, ByVal posComID As Integer, ByVal getDataFromTempTable As Boolean, ByVal calFromMainPrice As Boolean, ByVal saleMode As Integer, ByVal forProductNewGroupType As Integer) As DataTable
         Dim dt As DataTable
         Dim sql As String
-        Dim stringConcate As String
+        Dim totalPriceColumn As String
         Dim subConditionForOrderDetailID As String
 
         ' Empty means every line of the transaction. Otherwise the comma-separated ID list is
@@ -50,9 +50,9 @@ Partial Friend Class PrintReceiptMySQL
             subConditionForOrderDetailID = " "
         End If
 
-        Dim conditionForGroupOfOrderDetailID As String
+        Dim productSetTypeList As String
         ' Only lines with one of these ProductSetType values are totalled.
-        conditionForGroupOfOrderDetailID = "-13, -4, -2, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12"
+        productSetTypeList = "-13, -4, -2, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12"
 
 
         ' The table is dropped first so that rows left over from an earlier run on this computer
@@ -70,24 +70,24 @@ Partial Friend Class PrintReceiptMySQL
                     "Select od.ProductID, od.Amount as ProductAmount, od.TotalPrice, od.SalePrice " & _
                     "From DepositOrderDetail od " & _
                     "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
-                    " od.ProductSetType IN (" & conditionForGroupOfOrderDetailID & ") " & subConditionForOrderDetailID
+                    " od.ProductSetType IN (" & productSetTypeList & ") " & subConditionForOrderDetailID
         Else
             If getDataFromTempTable Then
                 ' False takes FoodTotalPrice and True takes FoodRetailPrice. SalePrice is always
                 ' CalculatePrice.
                 If calFromMainPrice = False Then
-                    stringConcate = " odpc.FoodTotalPrice "
+                    totalPriceColumn = " odpc.FoodTotalPrice "
                 Else
-                    stringConcate = " odpc.FoodRetailPrice "
+                    totalPriceColumn = " odpc.FoodRetailPrice "
                 End If
 
                 sql = "Insert INTO CurrentProductGroupSummary" & posComID & "(ProductID, Amount,  TotalPrice, SalePrice) " & _
-                        "Select odpc.FoodID, odpc.FoodAmount, " & stringConcate & ", odpc.CalculatePrice as SalePrice " & _
+                        "Select odpc.FoodID, odpc.FoodAmount, " & totalPriceColumn & ", odpc.CalculatePrice as SalePrice " & _
                         "From OrderDetailPriceCalculateTemp odpc, OrderDetailFront od " & _
                         "Where odpc.TransactionID = " & transID & " AND odpc.ComputerID = " & transComID & " AND " & _
                         " odpc.TransactionID = od.TransactionID AND odpc.ComputerID = od.ComputerID AND " & _
                          " odpc.OrderID = od.OrderDetailID AND " & _
-                        "od.ProductSetType IN (" & conditionForGroupOfOrderDetailID & ") " & subConditionForOrderDetailID
+                        "od.ProductSetType IN (" & productSetTypeList & ") " & subConditionForOrderDetailID
             Else
                 sql = "Insert INTO CurrentProductGroupSummary" & posComID & "(ProductID, Amount,  TotalPrice, SalePrice) " & _
                         "Select od.ProductID, od.Amount as ProductAmount, odd.TotalPrice, odd.SalePrice " & _
@@ -95,7 +95,7 @@ Partial Friend Class PrintReceiptMySQL
                         "Where odd.TransactionID = " & transID & " AND odd.ComputerID = " & transComID & " AND " & _
                         " odd.TransactionID = od.TransactionID AND odd.ComputerID = od.ComputerID AND " & _
                         " odd.OrderDetailID = od.OrderDetailID AND " & _
-                        "od.ProductSetType IN (" & conditionForGroupOfOrderDetailID & ") " & subConditionForOrderDetailID
+                        "od.ProductSetType IN (" & productSetTypeList & ") " & subConditionForOrderDetailID
             End If
         End If
 
@@ -345,7 +345,7 @@ Partial Friend Class PrintReceiptMySQL
 
 
         'When we print grouping product, if user want to print this product as flex product, we will group comment which link to the same OrderLinkID. So we want to remove the link which have OrderDeatailID != 0 and OrderDetail = other WM that already link comment
-        Dim haveJustOrderDetailIDZero As Boolean
+        Dim allLinkedRowsAreComments As Boolean
         ' Clears the parent mark when no row links to it any more, or when every linked row has
         ' ProductSetType -6.
         If printFlexProductInBill = False Then
@@ -355,16 +355,16 @@ Partial Friend Class PrintReceiptMySQL
                     If rows2.Length = 0 Then
                         dtOrder.Rows(j).Item("ParentOrderID") = 0
                     Else
-                        haveJustOrderDetailIDZero = True
+                        allLinkedRowsAreComments = True
                         For k = 0 To rows2.Length - 1
                             Select Case rows2(k).Item("ProductSetType")
                                 Case -6
                                 Case Else
-                                    haveJustOrderDetailIDZero = False
+                                    allLinkedRowsAreComments = False
                                     Exit For
                             End Select
                         Next
-                        If haveJustOrderDetailIDZero = True Then dtOrder.Rows(j).Item("ParentOrderID") = 0
+                        If allLinkedRowsAreComments = True Then dtOrder.Rows(j).Item("ParentOrderID") = 0
                     End If
                 End If
             Next
