@@ -20,7 +20,7 @@ Partial Class PrintReceiptMySQL
     ''' </summary>
     Private Shared Function ProductPaymentAndDiscountDetailGroupingProduct(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, ByVal groupOfOrderID As String, ByVal posComID As Integer, ByVal billOrdering As Integer, ByVal printFlexProductInBill As Integer, ByVal getDataFromTempTable As Boolean, ByVal calFromMainPrice As Boolean, ByVal useLockTable As Boolean, ByVal columnNameForProductName As String, ByVal isPriceAtProductSetParent As Boolean, ByVal isPrintEachDiscountInBill As Integer, ByVal saleMode As Integer, ByVal printReceiptForm As ReceiptFormat_Data.ReceiptPrintFormType) As DataTable
         Dim j As Integer
-        Dim GroupFilter, AddSubmitOrderDateTimeCol, sqlGetOtherResult, groupByOtherResult, GroupOfOrderItemComment, AddOtherColumnFromOrderDetail, JoinToProductDept, JoinFromSaleMode, WhereTransID_ComID, RetailPrice As String
+        Dim submitOrderDateTimeColumn, AddSubmitOrderDateTimeCol, sqlGetOtherResult, groupByOtherResult, groupFromOrderIDColumn, AddOtherColumnFromOrderDetail, joinExportSaleOrderDetail, exportSaleOrderDetailCondition, orderDetailIDCondition, totalPriceColumn As String
         Dim sql, OrderingByOrderDetailID As String
         Dim dt, otherResultDT As DataTable
         Dim groupFromOrderIDMaxLength As Integer
@@ -41,25 +41,25 @@ Partial Class PrintReceiptMySQL
                     safeOrderIDs.Add(orderID.ToString())
                 End If
             Next
-            WhereTransID_ComID = " AND od.OrderDetailID IN (" & String.Join(", ", safeOrderIDs) & ") "
+            orderDetailIDCondition = " AND od.OrderDetailID IN (" & String.Join(", ", safeOrderIDs) & ") "
         Else
-            WhereTransID_ComID = " "
+            orderDetailIDCondition = " "
         End If
 
         '------------------------------------------------------------------------------------
         ' Select all product
 
-        Dim simultaneousType As String = "-13, -6, -4, -2, -1, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12"
+        Dim productSetTypeList As String = "-13, -6, -4, -2, -1, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12"
         ' Only these ProductSetType values reach ProductPaymentAndDiscount; rows of any other
         ' type are never printed. The list is wrapped in parentheses for use after IN.
-        simultaneousType = "(" & simultaneousType & ")"
+        productSetTypeList = "(" & productSetTypeList & ")"
 
         ' Drop first so the Create If Not Exists below always builds the table with exactly
         ' the extra columns of this receipt form. A table left from a call with another form
         ' would keep its old column set, and the inserts that name the form columns would not
         ' match it.
-        Dim sql_mySQLVersion55AndBefore As String = "Drop Table If Exists OrderDetailAndDiscount" & posComID & ";"
-        dbUtil.sqlExecute(sql_mySQLVersion55AndBefore, objCnn)
+        Dim sqlOrderDetailAndDiscount As String = "Drop Table If Exists OrderDetailAndDiscount" & posComID & ";"
+        dbUtil.sqlExecute(sqlOrderDetailAndDiscount, objCnn)
 
         Select Case printReceiptForm
             Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC
@@ -70,7 +70,7 @@ Partial Class PrintReceiptMySQL
                 sqlGetOtherResult = " "
         End Select
 
-        sql_mySQLVersion55AndBefore = "Create Table If Not Exists OrderDetailAndDiscount" & posComID & _
+        sqlOrderDetailAndDiscount = "Create Table If Not Exists OrderDetailAndDiscount" & posComID & _
                                   " (ProductID int NOT NULL,  ProductName varchar(100) NULL, OrderDetailID int NOT NULL, ProductAmount decimal(18,4), ProductPrice decimal(18,4), " & _
                                   " ProductRetailPrice decimal(18,4), ProductTotalPrice decimal(18,4), ProductMinimumPrice decimal(18,4), " & _
                                   " SalePrice decimal(18,4), MemberDiscount decimal(18,4), StaffDiscount decimal(18,4), " & _
@@ -79,7 +79,7 @@ Partial Class PrintReceiptMySQL
                                   " ProductSetType int NOT NULL, SaleMode tinyint, ProductDeptID int, SubmitOrderDateTime datetime, " & _
                                   " OrderLinkID int NOT NULL, ParentOrderID int NOT NULL" & sqlGetOtherResult & "); "
 
-        dbUtil.sqlExecute(sql_mySQLVersion55AndBefore, objCnn)
+        dbUtil.sqlExecute(sqlOrderDetailAndDiscount, objCnn)
 
         ' Deposit orders: OrderDetailID holds DepositOrderID, and the named discount columns
         ' are 0. The whole gap lands in EachProductOtherDiscount, e.g. TotalPrice 100 and
@@ -95,14 +95,14 @@ Partial Class PrintReceiptMySQL
                     " od.VATType, od.ProductSetType, " & saleMode & ", p.ProductDeptID, od.SubmitOrderDateTime, 0, 0 " & _
                     "From DepositOrderDetail od, Products p " & _
                     "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
-                    " od.ProductID <> 0 AND od.ProductID = p.ProductID " & WhereTransID_ComID & _
+                    " od.ProductID <> 0 AND od.ProductID = p.ProductID " & orderDetailIDCondition & _
                     " UNION " & _
                     "Select od.ProductID, od.OtherProductName, od.DepositOrderID, od.Amount, (od.Price * od.Amount), " & _
                     " od.TotalRetailPrice, od.TotalPrice, 0, od.SalePrice, 0, 0, 0, 0, 0, 0, od.TotalPrice - od.SalePrice, " & _
                     " od.OrderStatusID, od.VATType, od.ProductSetType, " & saleMode & ", 0, od.SubmitOrderDateTime, 0, 0 " & _
                     "From DepositOrderDetail od " & _
                     "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
-                    " od.ProductID = 0 " & WhereTransID_ComID
+                    " od.ProductID = 0 " & orderDetailIDCondition
         Else
             ' Select all discount data. these data may be duplicate but total of each column of discount must equal to original
             ' Column in order table
@@ -122,28 +122,28 @@ Partial Class PrintReceiptMySQL
                     ' matching Export_Sale_OrderDetail row is left off the receipt. The join
                     ' columns name odpc or odd to match the source chosen by
                     ' getDataFromTempTable.
-                    JoinToProductDept = ", Export_Sale_OrderDetail sod "
+                    joinExportSaleOrderDetail = ", Export_Sale_OrderDetail sod "
                     If getDataFromTempTable = True Then
-                        JoinFromSaleMode = " AND sod.TransactionID = odpc.TransactionID ANd sod.ComputerID = odpc.ComputerID" & _
+                        exportSaleOrderDetailCondition = " AND sod.TransactionID = odpc.TransactionID ANd sod.ComputerID = odpc.ComputerID" & _
                             " AND sod.OrderDetailID = odpc.OrderID "
                     Else
-                        JoinFromSaleMode = " AND sod.TransactionID = odd.TransactionID ANd sod.ComputerID = odd.ComputerID" & _
+                        exportSaleOrderDetailCondition = " AND sod.TransactionID = odd.TransactionID ANd sod.ComputerID = odd.ComputerID" & _
                             " AND sod.OrderDetailID = odd.OrderDetailID "
                     End If
                 Case Else
                     sqlGetOtherResult = ""
                     AddOtherColumnFromOrderDetail = ""
-                    JoinToProductDept = ""
-                    JoinFromSaleMode = ""
+                    joinExportSaleOrderDetail = ""
+                    exportSaleOrderDetailCondition = ""
             End Select
             ' ProductRetailPrice always takes FoodRetailPrice. calFromMainPrice only decides
             ' whether ProductTotalPrice takes FoodTotalPrice (False) or FoodRetailPrice
             ' (True).
             If getDataFromTempTable = True Then
                 If calFromMainPrice = False Then
-                    RetailPrice = " FoodTotalPrice "
+                    totalPriceColumn = " FoodTotalPrice "
                 Else
-                    RetailPrice = " FoodRetailPrice "
+                    totalPriceColumn = " FoodRetailPrice "
                 End If
                 ' ProductPrice is unit price times amount, e.g. 2 × 45 = 90. Each half of the
                 ' UNION covers one case: catalog products take the name column chosen by
@@ -155,28 +155,28 @@ Partial Class PrintReceiptMySQL
                         " OtherPercentDiscount, PricePromotionDiscount, VoucherDiscount, EachProductOtherDiscount, OrderStatusID, " & _
                         " VATType, ProductSetType, SaleMode, ProductDeptID, SubmitOrderDateTime, OrderLinkID, ParentOrderID" & sqlGetOtherResult & ") " & _
                         "Select od.ProductID, p." & columnNameForProductName & ", od.OrderDetailID, od.Amount, (od.Price * od.Amount), " & _
-                        " odpc.FoodRetailPrice, " & RetailPrice & ", odpc.FoodMinimumPrice, odpc.CalculatePrice, odpc.MemberDiscount, " & _
+                        " odpc.FoodRetailPrice, " & totalPriceColumn & ", odpc.FoodMinimumPrice, odpc.CalculatePrice, odpc.MemberDiscount, " & _
                         " odpc.StaffDiscount, odpc.CouponDiscount, " & _
                         " odpc.OtherPercentDiscount, odpc.PricePromotionDiscount, odpc.VoucherDiscount, " & _
                         " odpc.EachProductOtherDiscount, od.OrderStatusID, odpc.VATType, od.ProductSetType, od.SaleMode, p.ProductDeptID, " & _
                         " od.SubmitOrderDateTime, 0, 0 " & AddOtherColumnFromOrderDetail & _
-                        "From OrderDetailPriceCalculateTemp odpc, OrderDetailFront od, Products p " & JoinToProductDept & _
+                        "From OrderDetailPriceCalculateTemp odpc, OrderDetailFront od, Products p " & joinExportSaleOrderDetail & _
                         "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
                         " od.TransactionID = odpc.TransactionID AND od.ComputerID = odpc.ComputerID AND " & _
                         " od.OrderDetailID = odpc.OrderID AND " & _
-                        " od.ProductID <> 0 AND od.ProductID = p.ProductID " & WhereTransID_ComID & JoinFromSaleMode & _
+                        " od.ProductID <> 0 AND od.ProductID = p.ProductID " & orderDetailIDCondition & exportSaleOrderDetailCondition & _
                         " UNION " & _
                         "Select od.ProductID, od.OtherFoodName, od.OrderDetailID, od.Amount, (od.Price * od.Amount), " & _
-                        " odpc.FoodRetailPrice, " & RetailPrice & ", odpc.FoodMinimumPrice, odpc.CalculatePrice, " & _
+                        " odpc.FoodRetailPrice, " & totalPriceColumn & ", odpc.FoodMinimumPrice, odpc.CalculatePrice, " & _
                         " odpc.MemberDiscount, odpc.StaffDiscount, odpc.CouponDiscount, " & _
                         " odpc.OtherPercentDiscount, odpc.PricePromotionDiscount, odpc.VoucherDiscount, " & _
                         " odpc.EachProductOtherDiscount, od.OrderStatusID, odpc.VATType, od.ProductSetType, od.SaleMode, 0, od.SubmitOrderDateTime, " & _
                         " 0, 0 " & AddOtherColumnFromOrderDetail & _
-                        "From OrderDetailPriceCalculateTemp odpc, OrderDetailFront od " & JoinToProductDept & _
+                        "From OrderDetailPriceCalculateTemp odpc, OrderDetailFront od " & joinExportSaleOrderDetail & _
                         "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
                         " od.TransactionID = odpc.TransactionID AND od.ComputerID = odpc.ComputerID AND " & _
                         " od.OrderDetailID = odpc.OrderID AND " & _
-                        " od.ProductID = 0 " & WhereTransID_ComID & JoinFromSaleMode
+                        " od.ProductID = 0 " & orderDetailIDCondition & exportSaleOrderDetailCondition
             Else
                 ' Insert product
                 sql = "Insert INTO OrderDetailAndDiscount" & posComID & "(ProductID, ProductName, OrderDetailID, ProductAmount, ProductPrice, " & _
@@ -188,22 +188,22 @@ Partial Class PrintReceiptMySQL
                         " odd.SalePrice, odd.MemberDiscount, odd.StaffDiscount, odd.CouponDiscount, odd.OtherPercentDiscount, odd.PricePromotionDiscount, " & _
                         " odd.VoucherDiscount, odd.EachProductOtherDiscount, od.OrderStatusID, od.VATType, od.ProductSetType, od.SaleMode, p.ProductDeptID, " & _
                         " od.SubmitOrderDateTime, 0, 0 " & AddOtherColumnFromOrderDetail & _
-                        "From OrderDiscountDetail odd, OrderDetail od, Products p " & JoinToProductDept & _
+                        "From OrderDiscountDetail odd, OrderDetail od, Products p " & joinExportSaleOrderDetail & _
                         "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
                         " od.TransactionID = odd.TransactionID AND od.ComputerID = odd.ComputerID AND " & _
                         " od.OrderDetailID = odd.OrderDetailID AND " & _
-                        " od.ProductID <> 0 AND od.ProductID = p.ProductID " & WhereTransID_ComID & JoinFromSaleMode & _
+                        " od.ProductID <> 0 AND od.ProductID = p.ProductID " & orderDetailIDCondition & exportSaleOrderDetailCondition & _
                         " UNION " & _
                         "Select od.ProductID, od.OtherFoodName, od.OrderDetailID, od.Amount, (od.Price * od.Amount), " & _
                         " odd.TotalRetailPrice, odd.TotalPrice, (od.MinimumPrice * od.Amount), " & _
                         " odd.SalePrice, odd.MemberDiscount, odd.StaffDiscount, odd.CouponDiscount, odd.OtherPercentDiscount, odd.PricePromotionDiscount, " & _
                         " odd.VoucherDiscount, odd.EachProductOtherDiscount, od.OrderStatusID, od.VATType, od.ProductSetType, od.SaleMode, 0, " & _
                         " od.SubmitOrderDateTime, 0, 0 " & AddOtherColumnFromOrderDetail & _
-                        "From OrderDiscountDetail odd, OrderDetail od " & JoinToProductDept & _
+                        "From OrderDiscountDetail odd, OrderDetail od " & joinExportSaleOrderDetail & _
                         "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
                         " od.TransactionID = odd.TransactionID AND od.ComputerID = odd.ComputerID AND " & _
                         " od.OrderDetailID = odd.OrderDetailID AND " & _
-                        " od.ProductID = 0 " & WhereTransID_ComID & JoinFromSaleMode
+                        " od.ProductID = 0 " & orderDetailIDCondition & exportSaleOrderDetailCondition
             End If
         End If
 
@@ -411,19 +411,19 @@ Partial Class PrintReceiptMySQL
             ' at different times prints as separate lines. The other orderings merge them and
             ' keep the earliest time.
             AddSubmitOrderDateTimeCol = ", od.SubmitOrderDateTime "
-            GroupFilter = ", od.SubmitOrderDateTime "
+            submitOrderDateTimeColumn = ", od.SubmitOrderDateTime "
         Else
             AddSubmitOrderDateTimeCol = " "
-            GroupFilter = ", Min(od.SubmitOrderDateTime) "
+            submitOrderDateTimeColumn = ", Min(od.SubmitOrderDateTime) "
         End If
 
         If isPrintEachDiscountInBill = 0 Then
             ' With discounts printed together, only the smallest OrderDetailID is kept.
             ' Otherwise the line keeps the sorted comma list of all merged IDs, which is what
             ' sizes GroupFromOrderID above.
-            GroupOfOrderItemComment = ", Min(od.OrderDetailID) "
+            groupFromOrderIDColumn = ", Min(od.OrderDetailID) "
         Else
-            GroupOfOrderItemComment = ",Group_Concat(od.OrderDetailID ORDER BY od.OrderDetailID) "
+            groupFromOrderIDColumn = ",Group_Concat(od.OrderDetailID ORDER BY od.OrderDetailID) "
         End If
         Select Case printReceiptForm
             Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC
@@ -455,10 +455,10 @@ Partial Class PrintReceiptMySQL
                         " Sum(SalePrice), Sum(MemberDiscount), Sum(StaffDiscount), Sum(CouponDiscount), " & _
                         " Sum(OtherPercentDiscount), Sum(PricePromotionDiscount), Sum(VoucherDiscount), " & _
                         " Sum(EachProductOtherDiscount), od.OrderStatusID, od.VATType, od.ProductSetType, 0, " & _
-                        " od.SaleMode, s.PositionPrefix, s.PrefixTextPrinting " & GroupFilter & ", OrderLinkID, " & _
-                        " ParentOrderID " & GroupOfOrderItemComment & AddOtherColumnFromOrderDetail & _
+                        " od.SaleMode, s.PositionPrefix, s.PrefixTextPrinting " & submitOrderDateTimeColumn & ", OrderLinkID, " & _
+                        " ParentOrderID " & groupFromOrderIDColumn & AddOtherColumnFromOrderDetail & _
                         "From OrderDetailAndDiscount" & posComID & " od, SaleMode s " & _
-                        "Where od.ProductAmount > 0 AND od.SaleMode = s.SaleModeID AND od.ProductSetType IN " & simultaneousType & " " & _
+                        "Where od.ProductAmount > 0 AND od.SaleMode = s.SaleModeID AND od.ProductSetType IN " & productSetTypeList & " " & _
                         " Group by od.ProductID, od.ProductName, od.OrderStatusID, od.VATType, od.ProductSetType, od.SaleMode, " & _
                         " s.PositionPrefix, s.PrefixTextPrinting " & AddSubmitOrderDateTimeCol & ", OrderLinkID, ParentOrderID " & groupByOtherResult
 
@@ -466,7 +466,7 @@ Partial Class PrintReceiptMySQL
         ' takes ProductAmount < 0 and marks 1. Sales and returns of the same product therefore
         ' stay apart: selling 3 and returning 1 prints 3 and -1, not 2. Rows with
         ' ProductAmount 0 match neither part. Both parts drop rows whose ProductSetType is
-        ' outside simultaneousType or whose SaleMode has no SaleMode row.
+        ' outside productSetTypeList or whose SaleMode has no SaleMode row.
         If existData = True Then
             sql = sql & " UNION " & _
                     "Select od.ProductID, od.ProductName, Min(od.OrderDetailID), Sum(ProductAmount), Sum(ProductPrice), " & _
@@ -475,10 +475,10 @@ Partial Class PrintReceiptMySQL
                     " Sum(SalePrice), Sum(MemberDiscount), Sum(StaffDiscount), Sum(CouponDiscount), " & _
                     " Sum(OtherPercentDiscount), Sum(PricePromotionDiscount), Sum(VoucherDiscount), " & _
                     " Sum(EachProductOtherDiscount), od.OrderStatusID, od.VATType, od.ProductSetType, 1, " & _
-                    " od.SaleMode, s.PositionPrefix, s.PrefixTextPrinting " & GroupFilter & ", OrderLinkID, " & _
-                    " ParentOrderID " & GroupOfOrderItemComment & AddOtherColumnFromOrderDetail & _
+                    " od.SaleMode, s.PositionPrefix, s.PrefixTextPrinting " & submitOrderDateTimeColumn & ", OrderLinkID, " & _
+                    " ParentOrderID " & groupFromOrderIDColumn & AddOtherColumnFromOrderDetail & _
                     "From OrderDetailAndDiscount" & posComID & " od, SaleMode s " & _
-                    "Where od.ProductAmount < 0 AND od.SaleMode = s.SaleModeID AND od.ProductSetType IN " & simultaneousType & " " & _
+                    "Where od.ProductAmount < 0 AND od.SaleMode = s.SaleModeID AND od.ProductSetType IN " & productSetTypeList & " " & _
                     " Group by od.ProductID, od.ProductName, od.OrderStatusID, od.VATType, od.ProductSetType, od.SaleMode, " & _
                     " s.PositionPrefix, s.PrefixTextPrinting " & AddSubmitOrderDateTimeCol & ", OrderLinkID, ParentOrderID " & groupByOtherResult
         End If
@@ -534,9 +534,9 @@ Partial Class PrintReceiptMySQL
                         " co.ParentOrderID = pad.ParentOrderID " & AddSubmitOrderDateTimeCol
             Case 4, 5
                 If isPrintEachDiscountInBill = 0 Then
-                    GroupOfOrderItemComment = "Min(pad.GroupFromOrderID) "
+                    groupFromOrderIDColumn = "Min(pad.GroupFromOrderID) "
                 Else
-                    GroupOfOrderItemComment = "Group_Concat(pad.GroupFromOrderID ORDER BY pad.GroupFromOrderID) "
+                    groupFromOrderIDColumn = "Group_Concat(pad.GroupFromOrderID ORDER BY pad.GroupFromOrderID) "
                 End If
                 Select Case printReceiptForm
                     Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC
@@ -571,7 +571,7 @@ Partial Class PrintReceiptMySQL
                         " " & 1 & " as OrderStatusID, 1 as VATType, 0 as ProductSetType, " & _
                         " Min(co.OrderingNo) as OrderingNo, 0 as OrderingLinkNo, co.OrderLinkID, co.IsReturnProduct, 0 as IsFlexible, " & _
                         " pad.SaleMode, pad.PositionPrefix, pad.PrefixTextPrinting, 0 as IsBuffetProduct, " & _
-                        " Min(pad.SubmitOrderDateTime) as SubmitOrderDateTime, " & GroupOfOrderItemComment & " " & _
+                        " Min(pad.SubmitOrderDateTime) as SubmitOrderDateTime, " & groupFromOrderIDColumn & " " & _
                         " as GroupFromOrderID " & AddOtherColumnFromOrderDetail & _
                         "From CurrentOrder" & posComID & " co, ProductPaymentAndDiscount" & posComID & " pad, ProductDept pd " & _
                         "Where co.ProductID = pad.ProductID AND co.OrderDetailID = pad.OrderDetailID AND " & _
