@@ -21,12 +21,12 @@ Partial Class PrintReceiptMySQL
     Private Shared Function ProductPaymentAndDiscountDetailGroupingProduct(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, ByVal groupOfOrderID As String, ByVal posComID As Integer, ByVal billOrdering As Integer, ByVal printFlexProductInBill As Integer, ByVal getDataFromTempTable As Boolean, ByVal calFromMainPrice As Boolean, ByVal useLockTable As Boolean, ByVal columnNameForProductName As String, ByVal isPriceAtProductSetParent As Boolean, ByVal isPrintEachDiscountInBill As Integer, ByVal saleMode As Integer, ByVal printReceiptForm As ReceiptFormat_Data.ReceiptPrintFormType) As DataTable
         Dim j As Integer
         Dim submitOrderDateTimeColumn, AddSubmitOrderDateTimeCol, sqlGetOtherResult, groupByOtherResult, groupFromOrderIDColumn, AddOtherColumnFromOrderDetail, joinExportSaleOrderDetail, exportSaleOrderDetailCondition, orderDetailIDCondition, totalPriceColumn As String
-        Dim sql, OrderingByOrderDetailID As String
+        Dim sql, orderDetailIDsToDelete As String
         Dim dt, otherResultDT As DataTable
         Dim groupFromOrderIDMaxLength As Integer
-        Dim existData As Boolean
+        Dim hasReturnOrder As Boolean
         Dim selectType, selectType_Group As Object
-        Dim findOtherPayment, normalSituation As Boolean
+        Dim writeBackRow, isGroupBySubmitDateTime As Boolean
 
         ' Select all order in OrderDetailAndDiscount table and select all product promotion with positive price
         ' Calculate total discount from orderID for all discount
@@ -213,40 +213,40 @@ Partial Class PrintReceiptMySQL
         otherResultDT = dbUtil.List(sql, objCnn)
 
         dt = New DataTable
-        Dim tempProductStaffDT As DataTable = New DataTable
+        Dim dtCommentLink As DataTable = New DataTable
         ' Every row was inserted with 0 in OrderLinkID and ParentOrderID, so the work table
         ' only gets other link values through the write-back loops below, which read them from
         ' otherResultDT.
-        SetAndLinkProductInProductSetAndCommentInDataTable(dbUtil, objCnn, transID, transComID, printFlexProductInBill, getDataFromTempTable, saleMode, dt, tempProductStaffDT, otherResultDT)
+        SetAndLinkProductInProductSetAndCommentInDataTable(dbUtil, objCnn, transID, transComID, printFlexProductInBill, getDataFromTempTable, saleMode, dt, dtCommentLink, otherResultDT)
         ' Select and update price for parent of product set and none has parent
         If isPriceAtProductSetParent = True Then
             SetProductInProductSetPriceInDataTable(dbUtil, objCnn, printReceiptForm, dt, otherResultDT)
-            OrderingByOrderDetailID = ""
+            orderDetailIDsToDelete = ""
             ' Rows are written back from otherResultDT by OrderDetailID. Set types 6, 7 and 1
             ' are always written. A row with a non-zero OrderLinkID or ParentOrderID is also
             ' written, except when printFlexProductInBill is 0 and its type is -6 or -1: those
             ' rows are collected and deleted after the loop instead. Rows meeting neither rule
             ' keep the values from the first insert.
             For j = 0 To otherResultDT.Rows.Count - 1 Step 1
-                findOtherPayment = False
+                writeBackRow = False
                 selectType = otherResultDT.Rows(j).Item("ProductSetType")
                 If selectType = 6 OrElse selectType = 7 OrElse selectType = 1 Then
-                    findOtherPayment = True
+                    writeBackRow = True
                 End If
                 If otherResultDT.Rows(j).Item("OrderLinkID") <> 0 Or otherResultDT.Rows(j).Item("ParentOrderID") <> 0 Then
                     If printFlexProductInBill = 0 Then
                         selectType_Group = otherResultDT.Rows(j).Item("ProductSetType")
                         If selectType_Group = -6 OrElse selectType_Group = -1 Then
-                            OrderingByOrderDetailID = OrderingByOrderDetailID & otherResultDT.Rows(j).Item("OrderDetailID") & ", "
-                            findOtherPayment = False
+                            orderDetailIDsToDelete = orderDetailIDsToDelete & otherResultDT.Rows(j).Item("OrderDetailID") & ", "
+                            writeBackRow = False
                         Else
-                            findOtherPayment = True
+                            writeBackRow = True
                         End If
                     Else ' print Falexible Product In Bill.
-                        findOtherPayment = True
+                        writeBackRow = True
                     End If
                 End If
-                If findOtherPayment = True Then
+                If writeBackRow = True Then
                     Select Case printReceiptForm
                         Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC
                             sqlGetOtherResult = ",SalePriceIncludeAll = " & otherResultDT.Rows(j).Item("SalePriceIncludeAll") & _
@@ -277,24 +277,24 @@ Partial Class PrintReceiptMySQL
                 End If
             Next j
 
-            If OrderingByOrderDetailID <> "" Then
+            If orderDetailIDsToDelete <> "" Then
                 ' Cuts the trailing ", " the loop leaves, e.g. "12, 15, " becomes "12, 15".
-                OrderingByOrderDetailID = Mid(OrderingByOrderDetailID, 1, Len(OrderingByOrderDetailID) - 2)
-                sql = "Delete From OrderDetailAndDiscount" & posComID & " Where OrderDetailID IN (" & OrderingByOrderDetailID & ") "
+                orderDetailIDsToDelete = Mid(orderDetailIDsToDelete, 1, Len(orderDetailIDsToDelete) - 2)
+                sql = "Delete From OrderDetailAndDiscount" & posComID & " Where OrderDetailID IN (" & orderDetailIDsToDelete & ") "
                 dbUtil.sqlExecute(sql, objCnn)
             End If
         Else
-            OrderingByOrderDetailID = ""
+            orderDetailIDsToDelete = ""
             ' Without set-parent pricing, only the links are copied back; prices stay as
             ' inserted.
             For j = 0 To otherResultDT.Rows.Count - 1 Step 1
-                findOtherPayment = False
+                writeBackRow = False
                 If otherResultDT.Rows(j).Item("OrderLinkID") <> 0 Or otherResultDT.Rows(j).Item("ParentOrderID") <> 0 Then
-                    findOtherPayment = True
+                    writeBackRow = True
                 Else
-                    findOtherPayment = False
+                    writeBackRow = False
                 End If
-                If findOtherPayment = True Then
+                If writeBackRow = True Then
                     sql = "Update OrderDetailAndDiscount" & posComID & " Set OrderLinkID =  " & otherResultDT.Rows(j).Item("OrderLinkID") & _
                         ", ParentOrderID = " & otherResultDT.Rows(j).Item("ParentOrderID") & " " & _
                         "Where OrderDetailID = " & otherResultDT.Rows(j).Item("OrderDetailID")
@@ -304,28 +304,28 @@ Partial Class PrintReceiptMySQL
         End If
         '--------------------------Check order Qty is less than 0 or not------------------------------------------
         sql = "Select OrderDetailID From OrderDetailAndDiscount" & posComID & " Where ProductAmount < 0 "
-        ' Returned items are stored with a negative ProductAmount. existData turns on the
+        ' Returned items are stored with a negative ProductAmount. hasReturnOrder turns on the
         ' returns part of the insert below and is passed to the grouping helpers.
         otherResultDT = dbUtil.List(sql, objCnn)
         If otherResultDT.Rows.Count > 0 Then
-            existData = True
+            hasReturnOrder = True
         Else
-            existData = False
+            hasReturnOrder = False
         End If
 
         '-------------------------------------------------------------------------------------------------
-        normalSituation = False
+        isGroupBySubmitDateTime = False
         ' Values 2 and 4 go to the product-group helper, 3 and 5 to the OrderDetailID helper.
         ' Value 6 uses the same OrderDetailID helper with its flag set and also turns on time
         ' grouping. CurrentOrder, which the final select joins, is not created in this method.
         Select Case billOrdering
             Case 2, 4
-                GenerateBillDetailGroupingOrderingByProductGroup(dbUtil, objCnn, transID, transComID, groupOfOrderID, posComID, printFlexProductInBill, getDataFromTempTable, existData, useLockTable, columnNameForProductName, printReceiptForm)
+                GenerateBillDetailGroupingOrderingByProductGroup(dbUtil, objCnn, transID, transComID, groupOfOrderID, posComID, printFlexProductInBill, getDataFromTempTable, hasReturnOrder, useLockTable, columnNameForProductName, printReceiptForm)
             Case 3, 5
-                GenerateBillDetailGroupingOrderingByOrderDetailID(dbUtil, objCnn, transID, transComID, groupOfOrderID, posComID, printFlexProductInBill, getDataFromTempTable, existData, useLockTable, columnNameForProductName, False, printReceiptForm)
+                GenerateBillDetailGroupingOrderingByOrderDetailID(dbUtil, objCnn, transID, transComID, groupOfOrderID, posComID, printFlexProductInBill, getDataFromTempTable, hasReturnOrder, useLockTable, columnNameForProductName, False, printReceiptForm)
             Case 6
-                normalSituation = True
-                GenerateBillDetailGroupingOrderingByOrderDetailID(dbUtil, objCnn, transID, transComID, groupOfOrderID, posComID, printFlexProductInBill, getDataFromTempTable, existData, useLockTable, columnNameForProductName, True, printReceiptForm)
+                isGroupBySubmitDateTime = True
+                GenerateBillDetailGroupingOrderingByOrderDetailID(dbUtil, objCnn, transID, transComID, groupOfOrderID, posComID, printFlexProductInBill, getDataFromTempTable, hasReturnOrder, useLockTable, columnNameForProductName, True, printReceiptForm)
         End Select
 
 
@@ -406,7 +406,7 @@ Partial Class PrintReceiptMySQL
         End If
         '----------------------------------------------------------------------------------
 
-        If normalSituation = True Then
+        If isGroupBySubmitDateTime = True Then
             ' Bill ordering 6 also groups by SubmitOrderDateTime, so the same product ordered
             ' at different times prints as separate lines. The other orderings merge them and
             ' keep the earliest time.
@@ -467,7 +467,7 @@ Partial Class PrintReceiptMySQL
         ' stay apart: selling 3 and returning 1 prints 3 and -1, not 2. Rows with
         ' ProductAmount 0 match neither part. Both parts drop rows whose ProductSetType is
         ' outside productSetTypeList or whose SaleMode has no SaleMode row.
-        If existData = True Then
+        If hasReturnOrder = True Then
             sql = sql & " UNION " & _
                     "Select od.ProductID, od.ProductName, Min(od.OrderDetailID), Sum(ProductAmount), Sum(ProductPrice), " & _
                     " Sum(ProductRetailPrice)," & _
@@ -488,7 +488,7 @@ Partial Class PrintReceiptMySQL
         ' Select order data
         Select Case billOrdering
             Case 2, 3, 6
-                If normalSituation = True Then
+                If isGroupBySubmitDateTime = True Then
                     ' One timestamp is taken and written to both CurrentOrder and
                     ' ProductPaymentAndDiscount because the select below matches them with
                     ' co.SubmitOrderDateTime = pad.SubmitOrderDateTime. NULL never equals NULL
