@@ -85,7 +85,7 @@ Partial Class PrintReceiptMySQL
         ' are 0. The whole gap lands in EachProductOtherDiscount, e.g. TotalPrice 100 and
         ' SalePrice 90 give 10. The extra receipt-form columns are not filled here and keep
         ' their default 0.
-        If saleMode = 4 Then
+        If saleMode = SyncValue.SaleMode_Type.Deposit Then
             sql = "Insert INTO OrderDetailAndDiscount" & posComID & "(ProductID, ProductName, OrderDetailID, ProductAmount, ProductPrice, " & _
                     " ProductRetailPrice, ProductTotalPrice, ProductMinimumPrice, SalePrice, MemberDiscount, StaffDiscount, CouponDiscount, " & _
                     " OtherPercentDiscount, PricePromotionDiscount, VoucherDiscount, EachProductOtherDiscount, OrderStatusID, " & _
