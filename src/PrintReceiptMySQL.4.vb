@@ -24,24 +24,18 @@ Partial Friend Class PrintReceiptMySQL
         Dim i, j As Integer
         Dim arrDRFind As DataRow()
         Dim sProductIDList As String = ""
-        Dim i_Min As Integer = 0
-        Dim i_Max As Integer = dtPrintOrder.Rows.Count - 1
-        For i = i_Min To i_Max
+        For i = 0 To dtPrintOrder.Rows.Count - 1
             sProductIDList &= dtPrintOrder.Rows(i)("ProductID") & ", "
         Next
         ' Strips the trailing ", ". For example "12, 15, " becomes "12, 15".
         sProductIDList = Mid(sProductIDList, 1, Len(sProductIDList) - 2)
         Dim sSQL As String = "Select * From ProductBuffetSetting Where ProductBuffetID IN (" & sProductIDList & ") "
         dtResult = dbUtil.List(sSQL, objCnn)
-        Dim i_ResultMin As Integer = 0
-        Dim i_ResultMax As Integer = dtResult.Rows.Count - 1
-        For i = i_ResultMin To i_ResultMax
+        For i = 0 To dtResult.Rows.Count - 1
             ' Every row with that ProductID is flagged, duplicates included. Rows with no buffet
             ' setting keep whatever IsBuffetProduct already held.
             arrDRFind = dtPrintOrder.Select("ProductID = " & dtResult.Rows(i)("ProductBuffetID"))
-            Dim j_Min As Integer = 0
-            Dim j_Max As Integer = arrDRFind.Length - 1
-            For j = j_Min To j_Max
+            For j = 0 To arrDRFind.Length - 1
                 arrDRFind(j)("IsBuffetProduct") = 1
             Next
         Next
@@ -244,8 +238,7 @@ Partial Friend Class PrintReceiptMySQL
                                 ' level are not looked up further.
                                 If arrDRFindLinkProduct(j)("ParentOrderID") <> 0 Then
                                     arrDRFindSubProduct = dtTmp.Select("OrderLinkID = " & arrDRFindLinkProduct(j)("ParentOrderID"))
-                                    Dim subProductLen As Integer = arrDRFindSubProduct.Length - 1
-                                    For k2 = 0 To subProductLen
+                                    For k2 = 0 To arrDRFindSubProduct.Length - 1
                                         sbuildSQL.Append(StringForCurrentOrderForGroupingOrderByProductGroup(arrDRFindSubProduct(k2)("ProductID"), arrDRFindSubProduct(k2)("OrderDetailID"), arrDRFindSubProduct(k2)("OrderLinkID"), _
                                             arrDRFindSubProduct(k2)("ParentOrderID"), iCountOrderingNo, arrDRFindSubProduct(k2)("ProductName"), arrDRFindSubProduct(k2)("ProductSetType"), arrDRFindSubProduct(k2)("ProductDeptID"), arrDRFindSubProduct(k2)("PrintReceiptGroupingDept"), _
                                             k1, arrDRFindSubProduct(k2)("SaleMode"), arrDRFindSubProduct(k2)("VATType"), arrDRFindSubProduct(k2)("IsSCDDiscount")) & ", ")
