@@ -17,7 +17,7 @@ Partial Friend Class PrintReceiptMySQL
     End Function
 
     Public Shared Sub SetIsBuffetProductForPrintOrderDataTable(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByRef dtPrintOrder As DataTable)
-        ' Without this exit an empty table leaves the ID list empty. Mid at 33 would then get a
+        ' Without this exit an empty table leaves the ID list empty. Mid below would then get a
         ' negative length and throw.
         If dtPrintOrder.Rows.Count = 0 Then Exit Sub
         Dim dtResult As DataTable
@@ -42,7 +42,7 @@ Partial Friend Class PrintReceiptMySQL
     End Sub
 
     ''' <summary>
-    ''' Tuple order must match the column list in the INSERT built at 97. Only the product name is
+    ''' Tuple order must match the column list in the product-group INSERT. Only the product name is
     ''' quoted, after passing through ReplaceSuitableStringForSQL.
     ''' </summary>
     Private Shared Function StringForCurrentOrderForGroupingOrderByProductGroup(ByVal productID As Integer, ByVal orderDetailID As Integer, ByVal orderLinkID As Integer, ByVal parentOrderID As Integer, _
@@ -92,7 +92,7 @@ Partial Friend Class PrintReceiptMySQL
     Private Shared Function GenerateBillDetailGroupingOrderingByProductGroup(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal transID As Integer, ByVal transComID As Integer, _
                 ByVal groupOfOrderID As String, ByVal posComID As Integer, ByVal printFlexProductInBill As Integer, ByVal getDataFromTempTable As Boolean, ByVal hasReturnOrder As Boolean, _
                 ByVal useLockTable As Boolean, ByVal columnNameForProductName As String, ByVal printReceiptForm As ReceiptFormat_Data.ReceiptPrintFormType) As Integer
-        Dim strSQL, strInsertStatement, strGroupOfOrderID, strViewOrderProductNotBreakSet, strColumnSCDDiscount As String
+        Dim strSQL, strInsertStatement, strGroupOfOrderID, strProductSetTypeList, strColumnSCDDiscount As String
         ' Dropping and recreating both work tables means no rows from an earlier receipt on the
         ' same terminal remain. The posComID suffix keeps terminals apart.
         strSQL = "Drop Table If Exists ProductGroupingData" & posComID & ";"
@@ -111,7 +111,7 @@ Partial Friend Class PrintReceiptMySQL
         strInsertStatement = "INSERT INTO CurrentOrder" & posComID & "(ProductID, OrderDetailID, OrderLinkID, ParentOrderID, OrderingNo, ProductName, ProductSetType, " & _
                                     "ProductDeptID, PrintReceiptGroupingDept, IsReturnProduct, SaleMode, VATType, IsSCDDiscount) VALUES "
         If groupOfOrderID <> "" Then strGroupOfOrderID = " AND od.OrderDetailID IN (" & groupOfOrderID & ") " Else strGroupOfOrderID = " "
-        strViewOrderProductNotBreakSet = "(-13, -6, -4, -2, -1, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12)"
+        strProductSetTypeList = "(-13, -6, -4, -2, -1, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12)"
         If useLockTable = True Then
             ' Under MySQL LOCK TABLES the session may only touch locked tables, and each alias
             ' must be locked under its own name. That is why od, pgd and co appear here beside the
@@ -132,7 +132,7 @@ Partial Friend Class PrintReceiptMySQL
         strSQL = "Insert INTO ProductGroupingData" & posComID & "(ProductID, ProductDeptID, ProductName, OrderDetailID, OrderLinkID, " & _
                 " ParentOrderID, ProductSetType, IsReturnProduct, SaleMode, VATType, IsSCDDiscount) Select Distinct " & _
                 "ProductID, ProductDeptID, ProductName, OrderDetailID, OrderLinkID, ParentOrderID, ProductSetType, 0, SaleMode, " & _
-                " VATType " & strColumnSCDDiscount & " From OrderDetailANDDiscount" & posComID & " od  Where ProductSetType IN " & strViewOrderProductNotBreakSet & _
+                " VATType " & strColumnSCDDiscount & " From OrderDetailANDDiscount" & posComID & " od  Where ProductSetType IN " & strProductSetTypeList & _
                 " AND ProductAmount > 0 AND ProductID <> 0 "
         dbUtil.sqlExecute(strSQL, objCnn)
         If hasReturnOrder Then
@@ -141,7 +141,7 @@ Partial Friend Class PrintReceiptMySQL
             strSQL = "Insert INTO ProductGroupingData" & posComID & "(ProductID, ProductDeptID, ProductName, OrderDetailID, OrderLinkID, " & _
                     " ParentOrderID, ProductSetType, IsReturnProduct, SaleMode, VATType, IsSCDDiscount) Select Distinct " & _
                     "ProductID, ProductDeptID, ProductName, OrderDetailID, OrderLinkID, ParentOrderID, ProductSetType, 1, SaleMode, " & _
-                    " VATType " & strColumnSCDDiscount & " From OrderDetailANDDiscount" & posComID & " od  Where ProductSetType IN " & strViewOrderProductNotBreakSet & _
+                    " VATType " & strColumnSCDDiscount & " From OrderDetailANDDiscount" & posComID & " od  Where ProductSetType IN " & strProductSetTypeList & _
                     " AND ProductID <> 0 AND ProductAmount < 0 "
             dbUtil.sqlExecute(strSQL, objCnn)
         End If
