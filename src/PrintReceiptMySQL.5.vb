@@ -39,7 +39,7 @@ Partial Friend Class PrintReceiptMySQL
                  "SubmitOrderDateTime datetime, " & _
                  "IsSCDDiscount tinyint NOT NULL); "
         dbUtil.sqlExecute(strSQL, objCnn)
-        Dim paramSQL As String = "INSERT INTO CurrentOrder" & posComID & "(ProductID, OrderDetailID, " & _
+        Dim insertStatement As String = "INSERT INTO CurrentOrder" & posComID & "(ProductID, OrderDetailID, " & _
                  "OrderLinkID, ParentOrderID, OrderingNo, ProductName, ProductSetType, VATType, ProductDeptID, " & _
                  "PrintReceiptGroupingDept, IsReturnProduct, SaleMode, OrderStatusID, SubmitOrderDateTime, IsSCDDiscount) VALUES "
         Dim strTmp As String
@@ -286,10 +286,10 @@ Partial Friend Class PrintReceiptMySQL
                 End If
             Next
 
-            CheckAndInsertDataIntoCurrentOrder(dbUtil, objCnn, paramSQL, False, totalRowCount, strSQLBuilder)
+            CheckAndInsertDataIntoCurrentOrder(dbUtil, objCnn, insertStatement, False, totalRowCount, strSQLBuilder)
         Next
 
-        CheckAndInsertDataIntoCurrentOrder(dbUtil, objCnn, paramSQL, True, totalRowCount, strSQLBuilder)
+        CheckAndInsertDataIntoCurrentOrder(dbUtil, objCnn, insertStatement, True, totalRowCount, strSQLBuilder)
 
         If useLockTable = True Then
             strSQL = "UnLock Tables;"
