@@ -29,23 +29,23 @@ Partial Class PrintReceiptMySQL
                                                   ByVal printReceiptForm As ReceiptFormat_Data.ReceiptPrintFormType) As DataTable
         Dim strCommand As String
         Dim dtProduct As DataTable
-        Dim dtProductGroup As DataTable
-        Dim dtDiscount As DataTable
+        Dim dtLink As DataTable
+        Dim dtComment As DataTable
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim length As Integer
+        Dim orderingNo As Integer
         Dim foundRows() As DataRow
         Dim foundRows1() As DataRow
         Dim tableName As String
-        Dim strExcludeProduct As String
+        Dim strProductSetTypeList As String
         Dim sqlStr As StringBuilder
-        Dim prodDisplayName As String
+        Dim totalPriceColumn As String
         Dim readRows As Integer
         Dim lockStr As String
-        Dim tableCurrentOrder As String
+        Dim sqlCurrentOrderTable As String
         Dim sqlInsertToCurrentOrder As String
-        Dim strOr As String
+        Dim strExportSaleCondition As String
         Dim strSpecial As String
         Dim strSpecialForSelect As String
         Dim showProduct As Boolean
@@ -62,18 +62,18 @@ Partial Class PrintReceiptMySQL
 
         ' Only the first select in each branch filters on this ProductSetType list. The free-text
         ' rows with ProductID = 0 are taken whatever their set type.
-        strExcludeProduct = "-13, -4, -6, -2, -1, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12"
+        strProductSetTypeList = "-13, -4, -6, -2, -1, 0, 1, 3, 4, 6, 7, 8, 9, 10, 11, 12"
 
-        tableCurrentOrder = "Drop Table If Exists CurrentOrder" & posComID & ";"
-        dbUtil.sqlExecute(tableCurrentOrder, objCnn)
+        sqlCurrentOrderTable = "Drop Table If Exists CurrentOrder" & posComID & ";"
+        dbUtil.sqlExecute(sqlCurrentOrderTable, objCnn)
 
-        tableCurrentOrder = "Create Table If Not Exists CurrentOrder" & posComID & " (OrderDetailID int NOT NULL,  " & _
+        sqlCurrentOrderTable = "Create Table If Not Exists CurrentOrder" & posComID & " (OrderDetailID int NOT NULL,  " & _
                             "OrderingNo int NOT NULL, OrderLinkID int NOT NULL, ParentOrderID int NOT NULL, " & _
                             "ProductName varchar(100) NULL,  ProductSetType int NOT NULL, OrderStatusID int NOT NULL, IsFlexible tinyint NOT NULL, SaleMode tinyint,  " & _
                             "SubmitOrderDateTime datetime NULL, " & _
                             "IsSCDDiscount tinyint NOT NULL); "
         'Set SubmitOrderDateTime for using export to other system
-        dbUtil.sqlExecute(tableCurrentOrder, objCnn)
+        dbUtil.sqlExecute(sqlCurrentOrderTable, objCnn)
 
         sqlInsertToCurrentOrder = "INSERT INTO CurrentOrder" & posComID & _
                                   "(OrderDetailID, OrderingNo, OrderLinkID, ParentOrderID, ProductName, ProductSetType, OrderStatusID, IsFlexible, SaleMode, SubmitOrderDateTime, " & _
@@ -115,7 +115,7 @@ Partial Class PrintReceiptMySQL
                             columnNameForProductName & " as ProductName, " & _
                             " OrderStatusID, " & saleMode & " as SaleMode, od.SubmitOrderDateTime, 0 as OrderLinkID, 0 as ParentOrderID " & _
                         " From DepositOrderDetail od, Products p " & _
-                        " Where od.ProductSetType IN (" & strExcludeProduct & ") AND  " & _
+                        " Where od.ProductSetType IN (" & strProductSetTypeList & ") AND  " & _
                         " od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND  " & _
                         " od.ProductID = p.ProductID AND od.ProductID <> 0 " & strSaleDateTime & " " & _
                         " UNION " & _
@@ -134,7 +134,7 @@ Partial Class PrintReceiptMySQL
                             columnNameForProductName & " as ProductName, " & _
                             " OrderStatusID, od.SaleMode, od.SubmitOrderDateTime, 0 as OrderLinkID, 0 as ParentOrderID " & _
                         " From " & tableName & " od, Products p " & _
-                        " Where od.ProductSetType IN (" & strExcludeProduct & ") AND  " & _
+                        " Where od.ProductSetType IN (" & strProductSetTypeList & ") AND  " & _
                         " od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND  " & _
                         " od.ProductID = p.ProductID AND od.ProductID <> 0 AND od.Deleted = 0 " & strSaleDateTime & " " & _
                         " UNION " & _
@@ -148,18 +148,18 @@ Partial Class PrintReceiptMySQL
 
         dtProduct = dbUtil.List(strCommand, objCnn)
 
-        dtProductGroup = New DataTable
-        dtDiscount = New DataTable
-        ' dtProductGroup and dtDiscount start empty. dtProduct is handed over before the loop,
+        dtLink = New DataTable
+        dtComment = New DataTable
+        ' dtLink and dtComment start empty. dtProduct is handed over before the loop,
         ' which then reads its OrderLinkID and ParentOrderID values.
         SetAndLinkProductInProductSetAndCommentInDataTable(dbUtil, objCnn, transID, transComID, printFlexProductInBill <> 0, _
-                                                           getDataFromTempTable, saleMode, dtProductGroup, dtDiscount, dtProduct)
+                                                           getDataFromTempTable, saleMode, dtLink, dtComment, dtProduct)
 
         sqlStr = New StringBuilder
-        ' length becomes OrderingNo, and the final select sorts by co.OrderingNo. The insert order
+        ' orderingNo fills OrderingNo, and the final select sorts by co.OrderingNo. The insert order
         ' here is therefore the print order: parent, then each set item, then that item's bundle
         ' items.
-        length = 0
+        orderingNo = 0
         For i = 0 To dtProduct.Rows.Count - 1
             ' Only rows still carrying OrderLinkID 0 start a printed group. Their children are
             ' pulled in by matching ParentOrderID to OrderLinkID, two levels deep: set items get a
@@ -177,11 +177,11 @@ Partial Class PrintReceiptMySQL
                 ' False, and once more after the loop with True.
                 readRows += 1
                 sqlStr.Append(StringForCurrentOrderForNotGroupingOrder(dtProduct.Rows(i).Item("OrderDetailID"), _
-                             length, dtProduct.Rows(i).Item("OrderLinkID"), dtProduct.Rows(i).Item("ParentOrderID"), _
+                             orderingNo, dtProduct.Rows(i).Item("OrderLinkID"), dtProduct.Rows(i).Item("ParentOrderID"), _
                              dtProduct.Rows(i).Item("ProductName"), dtProduct.Rows(i).Item("ProductSetType"), _
                              dtProduct.Rows(i).Item("OrderStatusID"), 0, dtProduct.Rows(i).Item("SaleMode"), strSaleDateTime, 0) & ", ")
 
-                length += 1
+                orderingNo += 1
                 If dtProduct.Rows(i).Item("ParentOrderID") <> 0 Then
                     foundRows1 = dtProduct.Select("OrderLinkID = " & dtProduct.Rows(i).Item("ParentOrderID"))
                     For j = 0 To foundRows1.Length - 1
@@ -218,11 +218,11 @@ Partial Class PrintReceiptMySQL
                         If showProduct Then
                             readRows += 1
                             sqlStr.Append(StringForCurrentOrderForNotGroupingOrder(foundRows1(j).Item("OrderDetailID"), _
-                                         length, foundRows1(j).Item("OrderLinkID"), foundRows1(j).Item("ParentOrderID"), _
+                                         orderingNo, foundRows1(j).Item("OrderLinkID"), foundRows1(j).Item("ParentOrderID"), _
                                          " -" & foundRows1(j).Item("ProductName"), foundRows1(j).Item("ProductSetType"), _
                                          foundRows1(j).Item("OrderStatusID"), isFlexProduct, foundRows1(j).Item("SaleMode"), strSaleDateTime, 0) & ", ")
 
-                            length += 1
+                            orderingNo += 1
                             If foundRows1(j).Item("ParentOrderID") <> 0 Then
                                 'Load product bundle
                                 foundRows = dtProduct.Select("OrderLinkID = " & foundRows1(j).Item("ParentOrderID"))
@@ -235,11 +235,11 @@ Partial Class PrintReceiptMySQL
 
                                     readRows += 1
                                     sqlStr.Append(StringForCurrentOrderForNotGroupingOrder(foundRows(k).Item("OrderDetailID"), _
-                                                 length, foundRows(k).Item("OrderLinkID"), foundRows(k).Item("ParentOrderID"), _
+                                                 orderingNo, foundRows(k).Item("OrderLinkID"), foundRows(k).Item("ParentOrderID"), _
                                                  "  -" & foundRows(k).Item("ProductName"), foundRows(k).Item("ProductSetType"), _
                                                  foundRows(k).Item("OrderStatusID"), 0, foundRows(k).Item("SaleMode"), strSaleDateTime, 0) & ", ")
 
-                                    length += 1
+                                    orderingNo += 1
                                 Next
                             End If
                         End If
@@ -272,7 +272,7 @@ Partial Class PrintReceiptMySQL
             " co.OrderDetailID = dod.DepositOrderID AND co.SaleMode = s.SaleModeID" & _
             " Order by co.OrderingNo "
         Else
-            ' These two receipt forms add columns from Export_Sale_OrderDetail. strOr joins it on
+            ' These two receipt forms add columns from Export_Sale_OrderDetail. strExportSaleCondition joins it on
             ' the alias of the branch below: odpc for the temp table, odd otherwise.
             Select Case printReceiptForm
                 Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC, _
@@ -291,28 +291,28 @@ Partial Class PrintReceiptMySQL
                     strSpecialForSelect = ", Export_Sale_OrderDetail sod "
 
                     If getDataFromTempTable Then
-                        strOr = " AND sod.TransactionID = odpc.TransactionID ANd sod.ComputerID = odpc.ComputerID AND sod.OrderDetailID = odpc.OrderID "
+                        strExportSaleCondition = " AND sod.TransactionID = odpc.TransactionID ANd sod.ComputerID = odpc.ComputerID AND sod.OrderDetailID = odpc.OrderID "
                     Else
-                        strOr = " AND sod.TransactionID = odd.TransactionID ANd sod.ComputerID = odd.ComputerID AND sod.OrderDetailID = odd.OrderDetailID "
+                        strExportSaleCondition = " AND sod.TransactionID = odd.TransactionID ANd sod.ComputerID = odd.ComputerID AND sod.OrderDetailID = odd.OrderDetailID "
                     End If
 
                 Case Else
                     strSpecial = ""
                     strSpecialForSelect = ""
-                    strOr = ""
+                    strExportSaleCondition = ""
             End Select
 
             If (getDataFromTempTable) Then
                 ' With calFromMainPrice, ProductTotalPrice is the retail price rather than the
                 ' calculated total.
                 If (Not calFromMainPrice) Then
-                    prodDisplayName = " odpc.FoodTotalPrice "
+                    totalPriceColumn = " odpc.FoodTotalPrice "
                 Else
-                    prodDisplayName = " odpc.FoodRetailPrice "
+                    totalPriceColumn = " odpc.FoodRetailPrice "
                 End If
 
                 strCommand = "Select co.OrderDetailID, odpc.FoodID as ProductID, co.ProductName, odpc.FoodAmount as ProductAmount, odpc.FoodPrice as ProductPrice, " & _
-                            " odpc.FoodRetailPrice as ProductRetailPrice, " & prodDisplayName & " as ProductTotalPrice, odpc.FoodMinimumPrice as ProductMinimumPrice, " & _
+                            " odpc.FoodRetailPrice as ProductRetailPrice, " & totalPriceColumn & " as ProductTotalPrice, odpc.FoodMinimumPrice as ProductMinimumPrice, " & _
                             " odpc.CalculatePrice as SalePrice, odpc.MemberDiscount, odpc.StaffDiscount, odpc.CouponDiscount, " & _
                             " odpc.OtherPercentDiscount, odpc.PricePromotionDiscount, odpc.VoucherDiscount, " & _
                             " odpc.EachProductOtherDiscount, co.OrderStatusID, odpc.VATType, co.ProductSetType, " & _
@@ -321,7 +321,7 @@ Partial Class PrintReceiptMySQL
                             " co.OrderDetailID as GroupFromOrderID " & strSpecial & _
                             " From OrderDetailPriceCalculateTemp odpc, CurrentOrder" & posComID & " co, SaleMode s " & strSpecialForSelect & _
                             "Where odpc.TransactionID = " & transID & " AND odpc.ComputerID = " & transComID & " AND " & _
-                            " co.OrderDetailID = odpc.OrderID AND co.SaleMode = s.SaleModeID " & strOr & _
+                            " co.OrderDetailID = odpc.OrderID AND co.SaleMode = s.SaleModeID " & strExportSaleCondition & _
                             "Order by co.OrderingNo "
             Else
                 ' Price and MinimumPrice are multiplied by Amount to give line totals; for example
@@ -337,7 +337,7 @@ Partial Class PrintReceiptMySQL
                             " From OrderDiscountDetail odd, OrderDetail od, CurrentOrder" & posComID & " co, SaleMode s " & strSpecialForSelect & _
                             "Where od.TransactionID = " & transID & " AND od.ComputerID = " & transComID & " AND " & _
                             " od.TransactionID = odd.TransactionID AND od.ComputerID = odd.ComputerID AND od.OrderDetailID = odd.OrderDetailID AND " & _
-                            " od.OrderDetailID = co.OrderDetailID AND co.SaleMode = s.SaleModeID " & strOr & _
+                            " od.OrderDetailID = co.OrderDetailID AND co.SaleMode = s.SaleModeID " & strExportSaleCondition & _
                             "Order by co.OrderingNo "
             End If
         End If
@@ -351,11 +351,11 @@ Partial Class PrintReceiptMySQL
             dbUtil.sqlExecute(lockStr, objCnn)
         End If
 
-        tableCurrentOrder = "Drop Table If Exists CurrentOrder" & posComID & ";"
-        dbUtil.sqlExecute(tableCurrentOrder, objCnn)
+        sqlCurrentOrderTable = "Drop Table If Exists CurrentOrder" & posComID & ";"
+        dbUtil.sqlExecute(sqlCurrentOrderTable, objCnn)
 
         If isPriceAtProductSetParent Then
-            SetProductInProductSetPriceInDataTable(dbUtil, objCnn, printReceiptForm, dtProductGroup, dtProduct)
+            SetProductInProductSetPriceInDataTable(dbUtil, objCnn, printReceiptForm, dtLink, dtProduct)
 
             If printFlexProductInBill = 0 Then
                 'Not show flex product
