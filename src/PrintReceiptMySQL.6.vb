@@ -84,7 +84,7 @@ Partial Class PrintReceiptMySQL
             ' Deposit mode reads the deposit tables instead, as od and dod. Under MySQL LOCK
             ' TABLES, every table used while locked must be listed, and each alias separately;
             ' that is why CurrentOrder is locked both bare and as "co".
-            If saleMode = 4 Then
+            If saleMode = SyncValue.SaleMode_Type.Deposit Then
                 lockStr = "Lock Table DepositOrderDetail od WRITE, DepositOrderDetail dod WRITE, DepositOrderProductLinkDetail osp WRITE, " & _
                            " Products p WRITE, CurrentOrder" & posComID & " WRITE, CurrentOrder" & posComID & " co WRITE, " & _
                            " DepositOrderCommentDetailLink WRITE, SaleMode s WRITE; "
@@ -100,7 +100,7 @@ Partial Class PrintReceiptMySQL
             dbUtil.sqlExecute(lockStr, objCnn)
         End If
 
-        If saleMode = 4 Then
+        If saleMode = SyncValue.SaleMode_Type.Deposit Then
             ' groupOfOrderID is a comma-separated ID list placed straight into IN (...). Empty
             ' means every line of the transaction.
             If groupOfOrderID <> "" Then
@@ -255,7 +255,7 @@ Partial Class PrintReceiptMySQL
         ' before it is read back.
         CheckAndInsertDataIntoCurrentOrder(dbUtil, objCnn, sqlInsertToCurrentOrder, True, readRows, sqlStr)
 
-        If saleMode = 4 Then
+        If saleMode = SyncValue.SaleMode_Type.Deposit Then
             ' Deposit lines carry no discount breakdown. Every named discount is 0, and the whole
             ' gap goes to EachProductOtherDiscount; for example TotalPrice 100 and SalePrice 90
             ' give 10. This select has no ProductSetType column.
