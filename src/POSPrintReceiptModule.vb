@@ -69,7 +69,7 @@ Partial Module POSPrintReceiptModule
                 If isReceiptBill Then
                     'ตรวจสอบว่าเป็น Print บิลสำหรับ SaleMode ไหน
                     If isForOtherReceipt = 0 Then
-                        If saleMode <> 4 Then
+                        If saleMode <> POSTypeClass.SaleMode.Deposit Then
                             tableHeaderFooter = GetReceiptHeaderOrFooter(clsVariable.POSDBUtil, clsVariable.POSConn, productLevelID, 0)
                         Else
                             'ปรับตอนทำการตรวจสอบบิล
@@ -87,7 +87,7 @@ Partial Module POSPrintReceiptModule
                 If isReceiptBill Then
                     'ตรวจสอบว่าเป็น Print บิลสำหรับ SaleMode ไหน
                     If isForOtherReceipt = 0 Then
-                        If saleMode <> 4 Then
+                        If saleMode <> POSTypeClass.SaleMode.Deposit Then
                             tableHeaderFooter = GetReceiptHeaderOrFooter(clsVariable.POSDBUtil, clsVariable.POSConn, productLevelID, 1)
                         Else
                             tableHeaderFooter = GetReceiptHeaderOrFooter(clsVariable.POSDBUtil, clsVariable.POSConn, productLevelID, 12)
@@ -153,7 +153,7 @@ Partial Module POSPrintReceiptModule
                                               ByRef strBeforeQR As String, ByRef strAfterQR As String, ByRef QRCodeString As String)
         strBeforeQR = headerFooterString : strAfterQR = ""
         QRCodeString = ""
-        Dim tmpStartQR, tmpEndQR As Integer, tmpCharindex As Double
+        Dim tmpStartQR, tmpEndQR As Integer
         tmpStartQR = InStr(headerFooterString, "#QR#")
         tmpEndQR = InStr(headerFooterString, "#/QR#")
         If tmpStartQR = 0 Or tmpEndQR = 0 Or tmpStartQR > tmpEndQR Then
