@@ -163,7 +163,7 @@ Partial Module POSPrintReceiptModule
 
 		' Sale mode 4 skips the table, guest count, customer and member block. Tier and discount
 		' staff lines are still added afterwards.
-		If Not saleMode = 4 Then
+		If Not saleMode = POSTypeClass.SaleMode.Deposit Then
 			Dim malayPax As String
 
 			If Not clsVariable.ForMalayformat Then
