@@ -200,8 +200,8 @@ Partial Module POSPrintReceiptModule
 
         ' Invariant culture keeps the Gregorian calendar and ASCII digits whatever the machine
         ' culture is.
-        Dim tranExpect As DateTime = rTransDetail("PaidTime")
-        qrURL = qrURL & "dt=" & tranExpect.ToString("yyyyMMddHHmmss", culture) & "&"
+        Dim paidTime As DateTime = rTransDetail("PaidTime")
+        qrURL = qrURL & "dt=" & paidTime.ToString("yyyyMMddHHmmss", culture) & "&"
 
 
         ' Unknown sale modes are reported as dine-in.
