@@ -34,8 +34,8 @@ Partial Module POSPrintReceiptModule
         Dim isPrintPromotion As Boolean = False
         Dim transactionBuffetDateTime, beforeBuffetDateTime As DateTime
         Dim SubTotalPrice, TotalPromoPrice, TotalItems, PromoDisc, totalproductPrice As Decimal
-        Dim numberOfProductDetail, i As Integer
-        Dim strDataValue, strDataDisplay, strSpaces, strAuthorizeStaffName, stringPromotionName, stringCouponName As String
+        Dim lastVoucherIndex, i As Integer
+        Dim strDataValue, strDataDisplay, strSpaces, strAuthorizeStaffName, strDescriptionHeader, strQtyHeader As String
         Dim drVoucher() As DataRow
 
 #Region "Voucher and Coupon"
@@ -46,8 +46,8 @@ Partial Module POSPrintReceiptModule
 
         ' On an empty table this is −1 and the loop does not run, leaving both voucher totals at
         ' zero.
-        numberOfProductDetail = dtVoucherCoupon.Rows.Count - 1
-        For i = 0 To numberOfProductDetail
+        lastVoucherIndex = dtVoucherCoupon.Rows.Count - 1
+        For i = 0 To lastVoucherIndex
             ' Only TypeID 5 rows count toward the printed voucher face value and the used amount.
             Select Case dtVoucherCoupon.Rows(i)("TypeID")
                 Case 5
@@ -108,11 +108,11 @@ Partial Module POSPrintReceiptModule
             ' The column header row prints only for the Malay format with column type 2.
             Select Case columnTypeForPrintProductDetail
                 Case 2
-                    stringCouponName = FrontUtil.POSLanguageFunction.GetLanguageText(24, 157, "Qty.") ' "จน."
-                    stringPromotionName = "   " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 158, "Description") ' "รายละเอียด"
+                    strQtyHeader = FrontUtil.POSLanguageFunction.GetLanguageText(24, 157, "Qty.") ' "จน."
+                    strDescriptionHeader = "   " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 158, "Description") ' "รายละเอียด"
                     strSpaces = FrontUtil.POSLanguageFunction.GetLanguageText(24, 159, "Unit") ' "ราคาต่อหน่วย"
                     strDataDisplay = FrontUtil.POSLanguageFunction.GetLanguageText(24, 160, "Total") '"ยอดรวม"
-                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(12, 5, stringCouponName, strSpaces, strDataDisplay, stringPromotionName, False))
+                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(12, 5, strQtyHeader, strSpaces, strDataDisplay, strDescriptionHeader, False))
                     arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(7, 5, "", "", "", "", False))
             End Select
         End If
