@@ -35,7 +35,7 @@ Partial Module POSPrintReceiptModule
         Dim transactionBuffetDateTime, beforeBuffetDateTime As DateTime
         Dim SubTotalPrice, TotalPromoPrice, TotalItems, PromoDisc, totalproductPrice As Decimal
         Dim lastVoucherIndex, i As Integer
-        Dim strDataValue, strDataDisplay, strSpaces, strAuthorizeStaffName, strDescriptionHeader, strQtyHeader As String
+        Dim strDataValue, strDataDisplay, strPriceText, strAuthorizeStaffName, strDescriptionHeader, strQtyHeader As String
         Dim drVoucher() As DataRow
 
 #Region "Voucher and Coupon"
@@ -110,9 +110,9 @@ Partial Module POSPrintReceiptModule
                 Case 2
                     strQtyHeader = FrontUtil.POSLanguageFunction.GetLanguageText(24, 157, "Qty.") ' "จน."
                     strDescriptionHeader = "   " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 158, "Description") ' "รายละเอียด"
-                    strSpaces = FrontUtil.POSLanguageFunction.GetLanguageText(24, 159, "Unit") ' "ราคาต่อหน่วย"
+                    strPriceText = FrontUtil.POSLanguageFunction.GetLanguageText(24, 159, "Unit") ' "ราคาต่อหน่วย"
                     strDataDisplay = FrontUtil.POSLanguageFunction.GetLanguageText(24, 160, "Total") '"ยอดรวม"
-                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(12, 5, strQtyHeader, strSpaces, strDataDisplay, strDescriptionHeader, False))
+                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(12, 5, strQtyHeader, strPriceText, strDataDisplay, strDescriptionHeader, False))
                     arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(7, 5, "", "", "", "", False))
             End Select
         End If
@@ -221,8 +221,7 @@ Partial Module POSPrintReceiptModule
                         End If
                 End Select
 
-                ' strDataDisplay carries the formatted quantity and strSpaces carries the line
-                ' price; the names do not match their use here.
+                ' strDataDisplay carries the formatted quantity and strPriceText the line price.
                 strDataDisplay = Format(dtProductDetail.Rows(i)("ProductAmount"), FrontUtil.clsUtilData.StringFormat_Amount)
                 Select Case clsVariable.receiptFormat.ReceiptFormType
                     Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC
@@ -238,17 +237,17 @@ Partial Module POSPrintReceiptModule
                     Case Else
                         SubTotal = dtProductDetail.Rows(i)("ProductTotalPrice")
                 End Select
-                strSpaces = Format(SubTotal, FrontUtil.clsUtilData.StringFormat_Price)
+                strPriceText = Format(SubTotal, FrontUtil.clsUtilData.StringFormat_Price)
 
                 Select Case clsVariable.receiptFormat.PrintPrefixVATType
                     Case ReceiptFormat_Data.PrintVATType.PrintVATTypeAfterPrice
                         Select Case dtProductDetail.Rows(i)("VATType")
                             Case 0
-                                strSpaces = Trim(strSpaces & " " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 132, "(N)"))
+                                strPriceText = Trim(strPriceText & " " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 132, "(N)"))
                             Case 1
-                                strSpaces = Trim(strSpaces & " " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 133, "(I)"))
+                                strPriceText = Trim(strPriceText & " " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 133, "(I)"))
                             Case 2
-                                strSpaces = Trim(strSpaces & " " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 134, "(E)"))
+                                strPriceText = Trim(strPriceText & " " & FrontUtil.POSLanguageFunction.GetLanguageText(24, 134, "(E)"))
 
                         End Select
                 End Select
@@ -258,7 +257,7 @@ Partial Module POSPrintReceiptModule
                 If isPrintOtherReceiptType <> 1 Then
                     Select Case columnTypeForPrintProductDetail
                         Case 1
-                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(13, 5, strDataDisplay, strDataValue, strSpaces))
+                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(13, 5, strDataDisplay, strDataValue, strPriceText))
                         Case 2
                             ' A zero quantity gives a unit price of 0 instead of dividing by zero.
                             ' Otherwise the unit price is the line total over the quantity; for
@@ -280,11 +279,11 @@ Partial Module POSPrintReceiptModule
                             Else
                                 SubTotal = 0
                             End If
-                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(12, 5, strDataDisplay, Format(SubTotal, FrontUtil.clsUtilData.StringFormat_Price), strSpaces, strDataValue, False))
+                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(12, 5, strDataDisplay, Format(SubTotal, FrontUtil.clsUtilData.StringFormat_Price), strPriceText, strDataValue, False))
                         Case 3
-                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(19, 5, PrintReceiptOrder_Data.GetStringProductNameAndAmountFor3ColumnAmountFirstFullName(strDataDisplay, strDataValue), "", strSpaces))
+                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(19, 5, PrintReceiptOrder_Data.GetStringProductNameAndAmountFor3ColumnAmountFirstFullName(strDataDisplay, strDataValue), "", strPriceText))
                         Case Else
-                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(4, 5, strDataValue, strDataDisplay, strSpaces))
+                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(4, 5, strDataValue, strDataDisplay, strPriceText))
                     End Select
 
                     If isPrintPromotion = True Then
@@ -639,21 +638,21 @@ Partial Module POSPrintReceiptModule
                     ' A bonus-converted promotion prints even with a zero amount; any other zero
                     ' amount is skipped.
                     If SubTotal <> 0 Or (SubTotal = 0 And isConvertPromotionToBonus = True) Then
-                        strSpaces = "-" & Format(SubTotal, FrontUtil.clsUtilData.StringFormat_Price)
+                        strPriceText = "-" & Format(SubTotal, FrontUtil.clsUtilData.StringFormat_Price)
                         If strDataDisplay = "" Then
-                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, strDataValue, "", strSpaces))
+                            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, strDataValue, "", strPriceText))
                         Else
                             ' This drops the trailing ", " left by the join loop.
                             strDataDisplay = Mid(strDataDisplay, 1, Len(strDataDisplay) - 2)
-                            Dim txtTotalLen As String = strDataValue & "(" & strDataDisplay & ") " & strSpaces
+                            Dim txtWholeLine As String = strDataValue & "(" & strDataDisplay & ") " & strPriceText
                             ' The voucher numbers go in parentheses on the same line when the
                             ' whole text fits one line in the receipt font. Otherwise they move to
                             ' a separate line below.
-                            If IsPrintTextInOneLine(clsVariable, txtTotalLen, FrontUtil.clsUtilData.POSReceiptProductAndPaymentFont) Then
+                            If IsPrintTextInOneLine(clsVariable, txtWholeLine, FrontUtil.clsUtilData.POSReceiptProductAndPaymentFont) Then
                                 strDataValue = strDataValue & "(" & strDataDisplay & ")"
-                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, strDataValue, "", strSpaces))
+                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, strDataValue, "", strPriceText))
                             Else
-                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, strDataValue, "", strSpaces))
+                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, strDataValue, "", strPriceText))
                                 strDataDisplay = "(" & strDataDisplay & ")"
                                 arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(9, 5, strDataDisplay, "", ""))
                             End If
