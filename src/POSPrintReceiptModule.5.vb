@@ -86,22 +86,22 @@ Partial Module POSPrintReceiptModule
         ' The loop runs one pass past the last row. That extra pass (i = dr.Length) flushes the
         ' final group's discount line and then exits at the check below.
         For i = 0 To dr.Length
-            Dim FlagPrintPerMember As Boolean
+            Dim isGroupEnd As Boolean
 
             ' A line is printed only when a group ends: on the extra pass, or when PriceGroupID or
             ' TypeID differs from the previous row. Rows of the same group that are not next to
             ' each other print as separate lines.
             If i = 0 Then
-                FlagPrintPerMember = False
+                isGroupEnd = False
             ElseIf i = dr.Length Then
-                FlagPrintPerMember = True
+                isGroupEnd = True
             ElseIf lastPriceGroupID <> dr(i)("PriceGroupID") Or lastTypeID <> dr(i)("TypeID") Then
-                FlagPrintPerMember = True
+                isGroupEnd = True
             Else
-                FlagPrintPerMember = False
+                isGroupEnd = False
             End If
 
-            If FlagPrintPerMember = True Then
+            If isGroupEnd = True Then
                 ' The discount prints as a negative number, but the caller's total gets the
                 ' positive value. For example, a group discount of 15 prints -15 and adds 15 to
                 ' summaryDiscountForEachOrder.
