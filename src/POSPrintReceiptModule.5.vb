@@ -176,10 +176,10 @@ Partial Module POSPrintReceiptModule
                     Case 0
                         Dim totalPoint As Decimal = dt.Rows(i)("TotalPoint")
                         dt.Rows(i)("AlreadyProcess") = 1
-                        Dim drToFindRedeemPaymentPoint() As DataRow = dt.Select("MemberID = " & dt.Rows(i)("MemberID") & " AND AlreadyProcess = 0")
-                        For k As Integer = 0 To drToFindRedeemPaymentPoint.Length - 1
-                            totalPoint += drToFindRedeemPaymentPoint(k)("TotalPoint")
-                            drToFindRedeemPaymentPoint(k)("AlreadyProcess") = 2
+                        Dim drSameMemberRows() As DataRow = dt.Select("MemberID = " & dt.Rows(i)("MemberID") & " AND AlreadyProcess = 0")
+                        For k As Integer = 0 To drSameMemberRows.Length - 1
+                            totalPoint += drSameMemberRows(k)("TotalPoint")
+                            drSameMemberRows(k)("AlreadyProcess") = 2
                         Next
                         dt.Rows(i)("TotalPoint") = totalPoint
                     Case 1
