@@ -258,7 +258,7 @@ Partial Module POSPrintReceiptModule
         Dim printOnlyCurrentPointBalance As Boolean
 
         Dim totalRewardPoint As Decimal
-        Dim currentHoldPay As Decimal
+        Dim billRewardPoint As Decimal
         Dim dtOfflineMember As DataTable
         ' A member ID of 0 or less means the member is looked up from this transaction's offline
         ' record. If there is no record, or its CalculateRewardStatus is 99, nothing is printed.
@@ -285,12 +285,12 @@ Partial Module POSPrintReceiptModule
             If dt.Rows.Count = 0 Then Exit Sub
 
             totalRewardPoint = dt.Rows(0)("TotalPoint")
-            currentHoldPay = 0
+            billRewardPoint = 0
 
         Else
 
             totalRewardPoint = dt.Rows(0)("PreviousPoint")
-            currentHoldPay = dt.Rows(0)("TotalPoint")
+            billRewardPoint = dt.Rows(0)("TotalPoint")
 
         End If
 
@@ -313,7 +313,7 @@ Partial Module POSPrintReceiptModule
                 printString = "Gunakan Terus Kartu Ponta Anda"
                 arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(POSTypeClass.Receipt_FontStyle.TitleStyle, POSTypeClass.Receipt_FontSize.SmallFontSize, printString, "", ""))
 
-                printString = "Tambah Poin Basic Anda : " & Format(currentHoldPay, clsUtilData.StringFormat_Amount)
+                printString = "Tambah Poin Basic Anda : " & Format(billRewardPoint, clsUtilData.StringFormat_Amount)
                 arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(POSTypeClass.Receipt_FontStyle.TitleStyle, POSTypeClass.Receipt_FontSize.SmallFontSize, printString, "", ""))
 
             Else
@@ -335,7 +335,7 @@ Partial Module POSPrintReceiptModule
                         toLoc = fromLoc + Len(stringFindSpecialCharac)
 
                         stringLineData = Mid(stringLineData, 1, fromLoc - 1) & _
-                        Format(currentHoldPay, clsUtilData.StringFormat_Amount) & Mid(stringLineData, toLoc)
+                        Format(billRewardPoint, clsUtilData.StringFormat_Amount) & Mid(stringLineData, toLoc)
                     End If
 
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(POSTypeClass.Receipt_FontStyle.TitleStyle, POSTypeClass.Receipt_FontSize.SmallFontSize, stringLineData, "", ""))
@@ -377,7 +377,7 @@ Partial Module POSPrintReceiptModule
             Else
                 printString = POSLanguageFunction.GetLanguageText(24, 41, "แต้มสะสมของใบเสร็จนี้") ''"แต้มสะสมของใบเสร็จนี้"
             End If
-            rewardPointString = Format(currentHoldPay, clsUtilData.StringFormat_Amount)
+            rewardPointString = Format(billRewardPoint, clsUtilData.StringFormat_Amount)
             arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(POSTypeClass.Receipt_FontStyle.DetailStyle, POSTypeClass.Receipt_FontSize.SmallFontSize, printString, "", rewardPointString))
 
             If clsUtilData.POSMembershipFeature <> POSTypeClass.MembershipFeatureType.Win_MemberNo Then
@@ -386,7 +386,7 @@ Partial Module POSPrintReceiptModule
                 If ProgramPropertyFunction.GetProgramPropertyValue(clsUtilData.POSProgramPropertyList, ProgramPropertyFunction.RewardPointConfigID.IsPrintTotalRewardPointInReceipt, 0) = 1 Then
                     If printOnlyCurrentPointBalance = True Then
                         printString = POSLanguageFunction.GetLanguageText(24, 115, "แต้มสะสมคงเหลือ")
-                        rewardPointString = Format(currentHoldPay + totalRewardPoint, clsUtilData.StringFormat_Amount)
+                        rewardPointString = Format(billRewardPoint + totalRewardPoint, clsUtilData.StringFormat_Amount)
                         arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(POSTypeClass.Receipt_FontStyle.DetailStyle, POSTypeClass.Receipt_FontSize.SmallFontSize, printString, "", rewardPointString))
                     End If
                 End If
