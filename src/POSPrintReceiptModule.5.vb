@@ -41,7 +41,7 @@ Partial Module POSPrintReceiptModule
         ' groups are tried in order and the first match wins. If none match, an empty array is
         ' returned. And does not short-circuit, so PromoTypeID is read even when rows were found.
         If dr.Length = 0 And dtPromotionSummary.Rows(promoIndex)("PromoTypeID") = 7 Then
-            Dim dtMainPriceGroup As DataTable = PrintReceiptMySQL.GetMainPriceGroupIDFromSubPromtoion(clsVariable.POSDBUtil, clsVariable.POSConn, dtPromotionSummary.Rows(promoIndex)("PriceGroupID"))
+            Dim dtMainPriceGroup As DataTable = PrintReceiptMySQL.GetMainPriceGroupIDFromSubPromotion(clsVariable.POSDBUtil, clsVariable.POSConn, dtPromotionSummary.Rows(promoIndex)("PriceGroupID"))
             Dim intRow As Integer
             For intRow = 0 To dtMainPriceGroup.Rows.Count - 1
                 dr = dtVoucherCoupon.Select("PriceGroupID = " & dtMainPriceGroup.Rows(intRow)("PriceGroupID"))

@@ -53,14 +53,14 @@ Partial Friend Class PrintReceiptMySQL
     End Function
 
     ''' <summary>
-    ''' Buffers VALUES tuples and writes them in one multi-row INSERT. Unless alwayInsert is set it
+    ''' Buffers VALUES tuples and writes them in one multi-row INSERT. Unless alwaysInsert is set it
     ''' flushes only above 300 buffered rows, so exactly 300 stays buffered. Count and builder are
     ''' reset on every flush, even an empty one.
     ''' </summary>
     Private Shared Sub CheckAndInsertDataIntoCurrentOrder(ByVal dbUtil As POSControl.CDBUtil, ByVal objCnn As MySqlConnection, _
-                ByVal insertStatement As String, ByVal alwayInsert As Boolean, ByRef noRow As Integer, ByRef strBuildSQL As StringBuilder)
+                ByVal insertStatement As String, ByVal alwaysInsert As Boolean, ByRef noRow As Integer, ByRef strBuildSQL As StringBuilder)
         Dim doInsert As Boolean
-        If alwayInsert = True Then
+        If alwaysInsert = True Then
             doInsert = True
         Else
             If noRow = 0 Then

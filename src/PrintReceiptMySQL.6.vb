@@ -454,7 +454,7 @@ Partial Class PrintReceiptMySQL
     ''' <summary>
     ''' Returns every PriceGroupID linked to the sub-promotion: none, one or several rows.
     ''' </summary>
-    Public Shared Function GetMainPriceGroupIDFromSubPromtoion(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, _
+    Public Shared Function GetMainPriceGroupIDFromSubPromotion(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, _
                                                                ByVal subPromoID As Integer) As DataTable
         Dim strCommand As String
 

@@ -170,7 +170,7 @@ Partial Friend Class PrintReceiptMySQL
                 productNameForOneLanguage = "ProductName"
             Case Else
                 productNameForOneLanguage = "ProductName" & productNameInLangID
-                RefreshFoodNameInOtherDetailPriceCalculateTemp(dbutil, objCnn, transID, transComID, groupOfOrderID, productNameForOneLanguage)
+                RefreshFoodNameInOrderDetailPriceCalculateTemp(dbutil, objCnn, transID, transComID, groupOfOrderID, productNameForOneLanguage)
         End Select
 
         ' These two receipt forms run the export calculation for this transaction before the lines
@@ -198,7 +198,7 @@ Partial Friend Class PrintReceiptMySQL
     ''' <summary>
     ''' Rewrites FoodName in OrderDetailPriceCalculateTemp using the given Products column.
     ''' </summary>
-    Private Shared Function RefreshFoodNameInOtherDetailPriceCalculateTemp(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection,
+    Private Shared Function RefreshFoodNameInOrderDetailPriceCalculateTemp(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection,
                                                                            ByVal transID As Integer, ByVal transComID As Integer, ByVal groupOfOrderID As String,
                                                                            ByVal columnNameForProductName As String) As Integer
         Dim dtOrderDetailTemp As DataTable
