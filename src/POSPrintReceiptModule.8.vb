@@ -218,28 +218,28 @@ Partial Module POSPrintReceiptModule
     ''' carries cashChange.
     ''' </summary>
     Friend Sub InsertReceiptPaymentDetailAndAveragePerCustomerIntoDataTable(ByVal clsVariable As ClassGlobalVariable, ByVal shopID As Integer, ByVal saleDate As Date, ByVal arrayPayment As List(Of POSTypeClass.PrintPaymentDetail_Data), ByVal indexForLastPayByCash As Integer, ByVal cashChange As Decimal, ByVal otherCashChange As Decimal, ByVal noCustomer As Integer, ByVal vatPercent As Decimal, ByVal isOPOSPrinting As Boolean, ByVal isPrintOtherReceiptType As Integer)
-        Dim visaAmt, salepriceAmt, smartcardAmt, prepaidAmt As Decimal
+        Dim visaAmt, salepriceAmt, totalPaymentAmt, prepaidAmt As Decimal
         Dim iLoop As Integer
         Dim isExchangeCurrency As Boolean
         ' These arrays start empty rather than Nothing, so the Count check after the loop
         ' works when no currency payment fills them.
         Dim newExchangeCurrencyRate() As Integer = {}
-        Dim receiptNumberForOnePaymentList As POSTypeClass.PrintPaymentDetail_Data
+        Dim payment As POSTypeClass.PrintPaymentDetail_Data
         Dim displayExchangeCurrency() As String = {}
 
-        smartcardAmt = 0
+        totalPaymentAmt = 0
         isExchangeCurrency = False
         For iLoop = 0 To arrayPayment.Count - 1
-            receiptNumberForOnePaymentList = arrayPayment(iLoop)
-            ' smartcardAmt sums the Amount of every payment, whatever its type, and is the
+            payment = arrayPayment(iLoop)
+            ' totalPaymentAmt sums the Amount of every payment, whatever its type, and is the
             ' base for Average Per Customer.
-            smartcardAmt = smartcardAmt + receiptNumberForOnePaymentList.Amount
+            totalPaymentAmt = totalPaymentAmt + payment.Amount
 
             Dim displayCashAmt As Decimal
             Dim displayAmount As String
             Dim displayCardNoWithAmoutOneLine As String
             Dim displayLabel As String
-            Select Case receiptNumberForOnePaymentList.PayTypeID
+            Select Case payment.PayTypeID
                 Case 1
                     ' With the exchange-currency feature on, no cash rows are printed in this
                     ' loop. The flag makes InsertPayByCashForCurrencyInfoDataTable print all
@@ -250,9 +250,9 @@ Partial Module POSPrintReceiptModule
                         ' 15.00 prints Cash : 100.00.
                         If clsUtilData.POSMainSystemCompany = POSTypeClass.MainSystemForCompany.Central Then
                             If indexForLastPayByCash = iLoop Then
-                                displayCashAmt = receiptNumberForOnePaymentList.Amount + cashChange
+                                displayCashAmt = payment.Amount + cashChange
                             Else
-                                displayCashAmt = receiptNumberForOnePaymentList.Amount
+                                displayCashAmt = payment.Amount
                             End If
                             displayAmount = Format(displayCashAmt, clsUtilData.StringFormat_Price)
                             arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 49, "Cash :"), "", displayAmount))
@@ -264,10 +264,10 @@ Partial Module POSPrintReceiptModule
                             ' :15.00.
                             If indexForLastPayByCash = iLoop Then
                                 If arrayPayment.Count > 1 Then
-                                    displayAmount = Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)
+                                    displayAmount = Format(payment.Amount, clsUtilData.StringFormat_Price)
                                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 49, "Cash :"), "", displayAmount))
                                 End If
-                                displayCashAmt = receiptNumberForOnePaymentList.Amount + cashChange
+                                displayCashAmt = payment.Amount + cashChange
                                 ' Without OPOS, Pay Cash and Change go on two rows (types 1
                                 ' and 2). With OPOS they share a single type 5 row.
                                 If isOPOSPrinting = False Then
@@ -279,7 +279,7 @@ Partial Module POSPrintReceiptModule
                                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 116, "Pay Cash") & " " & Format(displayCashAmt, clsUtilData.StringFormat_Price), "", displayAmount))
                                 End If
                             Else
-                                displayAmount = Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)
+                                displayAmount = Format(payment.Amount, clsUtilData.StringFormat_Price)
                                 arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 49, "Cash :"), "", displayAmount))
                             End If
                         End If
@@ -287,123 +287,123 @@ Partial Module POSPrintReceiptModule
                         isExchangeCurrency = True
                     End If
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
 
                 ' Types 5, 6 and 7 share one layout. Type 6 shows DisplayName and leaves
                 ' PaidByName out of the one-line text.
                 Case 5, 6, 7
                     Dim payTypeLabel As String = ""
-                    Select Case receiptNumberForOnePaymentList.PayTypeID
+                    Select Case payment.PayTypeID
                         Case 5  'IDPayTypeForPrepaidCard = 5
                             payTypeLabel = POSLanguageFunction.GetLanguageText(24, 51, "Credit :")
-                            visaAmt = visaAmt + receiptNumberForOnePaymentList.Amount
+                            visaAmt = visaAmt + payment.Amount
                         Case 6  'IDPayTypeForFEPrepaidCard = 6
-                            payTypeLabel = receiptNumberForOnePaymentList.DisplayName
-                            salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                            prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                            payTypeLabel = payment.DisplayName
+                            salepriceAmt = salepriceAmt + payment.Amount
+                            prepaidAmt = prepaidAmt + payment.PaymentVAT
                         Case 7  'Not actual to now - IDPayTypeForMoneyCoupon = 7
                             payTypeLabel = POSLanguageFunction.GetLanguageText(24, 53, "Money Coupon :")
-                            salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                            prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                            salepriceAmt = salepriceAmt + payment.Amount
+                            prepaidAmt = prepaidAmt + payment.PaymentVAT
                     End Select
-                    displayAmount = Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)
-                    Select Case receiptNumberForOnePaymentList.PayTypeID
+                    displayAmount = Format(payment.Amount, clsUtilData.StringFormat_Price)
+                    Select Case payment.PayTypeID
                         Case 6
                             displayCardNoWithAmoutOneLine = payTypeLabel & " " & displayAmount
                         Case Else
-                            displayCardNoWithAmoutOneLine = payTypeLabel & " " & receiptNumberForOnePaymentList.PaidByName & " " & displayAmount
+                            displayCardNoWithAmoutOneLine = payTypeLabel & " " & payment.PaidByName & " " & displayAmount
                     End Select
                     ' The fit test includes PaidByName except for type 6. When the text fits,
                     ' one type 18 row is added. When it does not, PaidByName goes on a type 9
                     ' row below, for type 6 as well.
                     If IsPrintTextInOneLine(clsVariable, displayCardNoWithAmoutOneLine, clsUtilData.POSReceiptProductAndPaymentFont) Then
-                        Select Case receiptNumberForOnePaymentList.PayTypeID
+                        Select Case payment.PayTypeID
                             Case 6
                             Case Else
-                                payTypeLabel &= " " & receiptNumberForOnePaymentList.PaidByName
+                                payTypeLabel &= " " & payment.PaidByName
                         End Select
                         arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(18, 5, payTypeLabel, "", displayAmount))
                     Else
                         arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, payTypeLabel, "", displayAmount))
-                        arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 5, receiptNumberForOnePaymentList.PaidByName, "", ""))
+                        arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 5, payment.PaidByName, "", ""))
                     End If
                 Case 3 'IDPayTypeForFESmartCard = 3
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 54, "Smartcard ID :") & receiptNumberForOnePaymentList.SmartCardID, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 54, "Smartcard ID :") & payment.SmartCardID, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
                 Case 9
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 55, "Prepaid : ") & receiptNumberForOnePaymentList.PaidByName, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 55, "Prepaid : ") & payment.PaidByName, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
 
                 Case 4 'IDPayTypeForCheque = 4
-                    displayLabel = receiptNumberForOnePaymentList.CreditCardno
+                    displayLabel = payment.CreditCardno
                     ' Cheque numbers longer than 12 characters are cut to 12 and followed by
                     ' "...", so "1234567890123456" prints as "123456789012...".
                     If displayLabel <> "" Then If Len(displayLabel) > 12 Then displayLabel = Mid(displayLabel, 1, 12) & "..."
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 56, "Cheque : ") & displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 56, "Cheque : ") & displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
 
                 Case 2 'IDPayTypeForCreditCard = 2
-                    displayLabel = receiptNumberForOnePaymentList.CreditCardno
+                    displayLabel = payment.CreditCardno
                     ' A card type, when given, replaces the generic Credit card label.
-                    If receiptNumberForOnePaymentList.CreditCardType <> "" Then
-                        displayLabel = receiptNumberForOnePaymentList.CreditCardType & " " & displayLabel
+                    If payment.CreditCardType <> "" Then
+                        displayLabel = payment.CreditCardType & " " & displayLabel
                     Else
                         displayLabel = POSLanguageFunction.GetLanguageText(24, 57, "Credit card : ") & displayLabel
                     End If
                     ' The fit test joins label and amount with no space. When the text does
                     ' not fit, the amount moves to a type 2 row of its own.
-                    If IsPrintTextInOneLine(clsVariable, displayLabel & Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price), clsUtilData.POSReceiptProductAndPaymentFont) Then
-                        arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                    If IsPrintTextInOneLine(clsVariable, displayLabel & Format(payment.Amount, clsUtilData.StringFormat_Price), clsUtilData.POSReceiptProductAndPaymentFont) Then
+                        arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
                     Else
                         arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(1, 5, displayLabel, "", ""))
-                        arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(2, 5, "", "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                        arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(2, 5, "", "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
                     End If
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
                 Case 1300 'paidby is QR, PayTypeID = 1300
                     ' QR and wallet payments add a second row with the Trans ID, taken from
                     ' CreditCardno with spaces trimmed.
-                    displayLabel = "QR\ " & receiptNumberForOnePaymentList.PaidByName
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
-                    displayLabel = "Trans ID : " & Trim(receiptNumberForOnePaymentList.CreditCardno)
+                    displayLabel = "QR\ " & payment.PaidByName
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
+                    displayLabel = "Trans ID : " & Trim(payment.CreditCardno)
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(1, 5, displayLabel, "", ""))
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
                 Case 1301 'paidby is Wallet, PayTypeID = 1301
-                    displayLabel = "Wallet\ " & receiptNumberForOnePaymentList.PaidByName
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
-                    displayLabel = "Trans ID : " & Trim(receiptNumberForOnePaymentList.CreditCardno)
+                    displayLabel = "Wallet\ " & payment.PaidByName
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
+                    displayLabel = "Trans ID : " & Trim(payment.CreditCardno)
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(1, 5, displayLabel, "", ""))
 
-                    salepriceAmt = salepriceAmt + receiptNumberForOnePaymentList.Amount
-                    prepaidAmt = prepaidAmt + receiptNumberForOnePaymentList.PaymentVAT
+                    salepriceAmt = salepriceAmt + payment.Amount
+                    prepaidAmt = prepaidAmt + payment.PaymentVAT
                 Case 1136 'PayTypeID = 1136
                     ' CreditCardno must hold two parts separated by "|". The part after the
                     ' separator is printed as the Trans ID. Without a "|",
                     ' arrayCardNoAndPANSC(1) throws IndexOutOfRangeException.
-                    Dim arrayCardNoAndPANSC() As String = Split(receiptNumberForOnePaymentList.CreditCardno, "|")
-                    displayLabel = receiptNumberForOnePaymentList.PaidByName
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                    Dim arrayCardNoAndPANSC() As String = Split(payment.CreditCardno, "|")
+                    displayLabel = payment.PaidByName
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
                     displayLabel = "Trans ID : " & Trim(arrayCardNoAndPANSC(1))
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(1, 5, displayLabel, "", ""))
 
                 ' The part before "|" is passed to
                 ' ValueDesign_DisplayCashCardNoForPrintReceipt, and only its result is
                 ' printed. Like 1136, 1004 and 1130, these types add nothing to salepriceAmt
-                ' or prepaidAmt, but they still count in smartcardAmt.
+                ' or prepaidAmt, but they still count in totalPaymentAmt.
                 Case 1137, 1138
-                    Dim arrayCardNoAndPANSC() As String = Split(receiptNumberForOnePaymentList.CreditCardno, "|")
+                    Dim arrayCardNoAndPANSC() As String = Split(payment.CreditCardno, "|")
                     displayLabel = POSLanguageFunction.GetLanguageText(24, 174, "Cash Card No.") & " : " & clsUtilData.POSLink2OtherSystem.ValueDesign_DisplayCashCardNoForPrintReceipt(arrayCardNoAndPANSC(0))
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
                     displayLabel = "Trans ID : " & Trim(arrayCardNoAndPANSC(1))
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(1, 5, displayLabel, "", ""))
 
@@ -412,47 +412,47 @@ Partial Module POSPrintReceiptModule
                 ' follows (language text 24, 58) shows the sum of every other payment in the
                 ' list. For example, 1004 for 200.00 plus cash of 50.00 prints 200.00 on this
                 ' row and 50.00 as outstanding.
-                Case 1004 'Is because have case pay by debit card for pay debit and sale retail so can't to get condition for PayByTypeID , must be use receiptNumberForOnePaymentList.PayTypeID
-                    displayLabel = receiptNumberForOnePaymentList.PaidByName & " : "
-                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(18, 5, displayLabel, "", Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)))
+                Case 1004 'Is because have case pay by debit card for pay debit and sale retail so can't to get condition for PayByTypeID , must be use payment.PayTypeID
+                    displayLabel = payment.PaidByName & " : "
+                    arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(18, 5, displayLabel, "", Format(payment.Amount, clsUtilData.StringFormat_Price)))
 
                     ' salepriceAmt is reset and rebuilt over the whole list, not just the
                     ' entries already seen. The outstanding amount therefore does not depend
                     ' on where the 1004 entry sits among the payments.
                     salepriceAmt = 0
                     Dim tmpIndex As Integer
-                    Dim existOrderList As POSTypeClass.PrintPaymentDetail_Data
+                    Dim eachPayment As POSTypeClass.PrintPaymentDetail_Data
                     For tmpIndex = 0 To arrayPayment.Count - 1
-                        existOrderList = arrayPayment(tmpIndex)
-                        Select Case existOrderList.PayTypeID
+                        eachPayment = arrayPayment(tmpIndex)
+                        Select Case eachPayment.PayTypeID
                             Case 1004
                             Case Else
-                                salepriceAmt = salepriceAmt + existOrderList.Amount
+                                salepriceAmt = salepriceAmt + eachPayment.Amount
                         End Select
                     Next
                     displayLabel = POSLanguageFunction.GetLanguageText(24, 58, "มียอดค้างชำระ :")
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", Format(salepriceAmt, clsUtilData.StringFormat_Price)))
                 ' 1130 prints name and card number only, with no amount.
                 Case 1130
-                    displayLabel = receiptNumberForOnePaymentList.PaidByName & " : " & receiptNumberForOnePaymentList.CreditCardno
+                    displayLabel = payment.PaidByName & " : " & payment.CreditCardno
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 5, displayLabel, "", ""))
                 Case Else
                     ' When isPrintOtherReceiptType is 1, name and number are printed with no
                     ' amount. Otherwise the layout follows the card rows, one line or two
                     ' depending on fit.
                     If isPrintOtherReceiptType <> 1 Then 'else is case print cup receipt printing
-                        displayLabel = receiptNumberForOnePaymentList.PaidByName & " : " & receiptNumberForOnePaymentList.CreditCardno
-                        displayAmount = Format(receiptNumberForOnePaymentList.Amount, clsUtilData.StringFormat_Price)
+                        displayLabel = payment.PaidByName & " : " & payment.CreditCardno
+                        displayAmount = Format(payment.Amount, clsUtilData.StringFormat_Price)
                         displayCardNoWithAmoutOneLine = displayLabel & " " & displayAmount
                         If IsPrintTextInOneLine(clsVariable, displayCardNoWithAmoutOneLine, clsUtilData.POSReceiptProductAndPaymentFont) Then
                             arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(18, 5, displayLabel, "", displayAmount))
                         Else
-                            displayLabel = receiptNumberForOnePaymentList.PaidByName
+                            displayLabel = payment.PaidByName
                             arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, displayLabel, "", displayAmount))
-                            arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 5, receiptNumberForOnePaymentList.CreditCardno, "", ""))
+                            arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 5, payment.CreditCardno, "", ""))
                         End If
                     Else
-                        displayLabel = receiptNumberForOnePaymentList.PaidByName & " : " & receiptNumberForOnePaymentList.CreditCardno
+                        displayLabel = payment.PaidByName & " : " & payment.CreditCardno
                         arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(9, 5, displayLabel, "", ""))
                     End If
             End Select
@@ -495,7 +495,7 @@ Partial Module POSPrintReceiptModule
                     ' cannot throw DivideByZeroException. For example, 450.00 paid by 3
                     ' customers prints 150.00.
                     If noCustomer <= 0 Then noCustomer = 1
-                    salepriceAmt = smartcardAmt / noCustomer
+                    salepriceAmt = totalPaymentAmt / noCustomer
                     arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(5, 5, POSLanguageFunction.GetLanguageText(24, 63, "Average Per Customer"), "", Format(salepriceAmt, clsUtilData.StringFormat_Price)))
                 End If
             Catch ex As Exception
