@@ -18,7 +18,7 @@ Partial Module POSPrintReceiptModule
         If hasVSmartPoint = False Then Exit Sub
 
         Dim vSmartCardDetail As DataTable = POSDBSQLFront.POSManageTransaction.TELROMEX_GetVSmartLoyaltyCardDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, isFrontTable)
-        Dim printDate As String
+        Dim printText As String
         Dim i As Integer
         Dim vSmartPoint As Decimal
         Dim vTotalEarnedToday As String
@@ -37,11 +37,11 @@ Partial Module POSPrintReceiptModule
                 End If
 
                 If Trim(orderLoyaltyData.Rows(0)("LoyaltyCardNo")) <> "" Then
-                    printDate = POSLanguageFunction.GetLanguageText(24, 141, "TELROMEX Blue Card No.") & " " & orderLoyaltyData.Rows(0)("LoyaltyCardNo")
-                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printDate, "", ""))
+                    printText = POSLanguageFunction.GetLanguageText(24, 141, "TELROMEX Blue Card No.") & " " & orderLoyaltyData.Rows(0)("LoyaltyCardNo")
+                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printText, "", ""))
                 ElseIf Trim(orderLoyaltyData.Rows(0)("TelephoneNo")) <> "" Then
-                    printDate = POSLanguageFunction.GetLanguageText(24, 162, "Telephone No.") & " " & orderLoyaltyData.Rows(0)("TelephoneNo")
-                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printDate, "", ""))
+                    printText = POSLanguageFunction.GetLanguageText(24, 162, "Telephone No.") & " " & orderLoyaltyData.Rows(0)("TelephoneNo")
+                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printText, "", ""))
                 End If
             End If
             arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(6, 5, "", "", ""))
@@ -49,8 +49,8 @@ Partial Module POSPrintReceiptModule
             Dim headerFooterData As DataTable = PrintReceiptMySQL.GetLoyaltyCardHeaderFooter(clsVariable.POSDBUtil, clsVariable.POSConn, 4)
             For i = 0 To headerFooterData.Rows.Count - 1
                 If IsDBNull(headerFooterData.Rows(i)("TextInLine")) = False Then
-                    printDate = headerFooterData.Rows(i)("TextInLine")
-                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(3, 5, "", printDate, ""))
+                    printText = headerFooterData.Rows(i)("TextInLine")
+                    arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(3, 5, "", printText, ""))
                 End If
             Next
 
@@ -77,9 +77,9 @@ Partial Module POSPrintReceiptModule
             ' for it.
             If vSmartCardDetail.Rows(0)("Customer_Name") <> "" Then arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, vSmartCardDetail.Rows(0)("Customer_Name"), "", ""))
 
-            printDate = POSLanguageFunction.GetLanguageText(24, 141, "TELROMEX Blue Card No.") & " "
-            If IsDBNull(vSmartCardDetail.Rows(0)("Card_No")) = False Then printDate &= vSmartCardDetail.Rows(0)("Card_No")
-            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printDate, "", ""))
+            printText = POSLanguageFunction.GetLanguageText(24, 141, "TELROMEX Blue Card No.") & " "
+            If IsDBNull(vSmartCardDetail.Rows(0)("Card_No")) = False Then printText &= vSmartCardDetail.Rows(0)("Card_No")
+            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, printText, "", ""))
 
             arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(6, 5, "", "", ""))
 
@@ -87,22 +87,22 @@ Partial Module POSPrintReceiptModule
             ' its sign flipped. For example, Point_Balance 500 and TRN_Point -200 print Total 300
             ' and Redemption 200. Both lines are skipped when TRN_Point is 0.
             If vSmartCardDetail.Rows(0)("TRN_Point") <> 0 Then
-                printDate = POSLanguageFunction.GetLanguageText(24, 142, "Total Points")
+                printText = POSLanguageFunction.GetLanguageText(24, 142, "Total Points")
                 vSmartPoint = vSmartCardDetail.Rows(0)("Point_Balance") + vSmartCardDetail.Rows(0)("TRN_Point")
-                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printDate, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
+                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printText, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
 
-                printDate = POSLanguageFunction.GetLanguageText(24, 143, "Redemption Points")
+                printText = POSLanguageFunction.GetLanguageText(24, 143, "Redemption Points")
                 vSmartPoint = -vSmartCardDetail.Rows(0)("TRN_Point")
-                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printDate, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
+                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printText, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
             End If
 
-            printDate = POSLanguageFunction.GetLanguageText(24, 144, "Balance Points")
+            printText = POSLanguageFunction.GetLanguageText(24, 144, "Balance Points")
             vSmartPoint = vSmartCardDetail.Rows(0)("Point_Balance")
-            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printDate, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
+            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printText, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
 
-            printDate = POSLanguageFunction.GetLanguageText(24, 145, "Reward Points")
+            printText = POSLanguageFunction.GetLanguageText(24, 145, "Reward Points")
             vSmartPoint = vSmartCardDetail.Rows(0)("Return_Point")
-            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printDate, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
+            arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, printText, "", Format(vSmartPoint, clsUtilData.StringFormat_Amount)))
 
             If IsDBNull(vSmartCardDetail.Rows(0)("Slip_Message_1")) Then vSmartCardDetail.Rows(0)("Slip_Message_1") = ""
             If IsDBNull(vSmartCardDetail.Rows(0)("Slip_Message_2")) Then vSmartCardDetail.Rows(0)("Slip_Message_2") = ""
@@ -132,8 +132,8 @@ Partial Module POSPrintReceiptModule
         ' which always comes last.
         For i = 0 To headerFooterData2.Rows.Count - 1
             If IsDBNull(headerFooterData2.Rows(i)("TextInLine")) = False Then
-                printDate = headerFooterData2.Rows(i)("TextInLine")
-                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(3, 5, "", printDate, ""))
+                printText = headerFooterData2.Rows(i)("TextInLine")
+                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(3, 5, "", printText, ""))
             End If
         Next
 
