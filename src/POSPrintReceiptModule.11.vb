@@ -170,7 +170,7 @@ Partial Module POSPrintReceiptModule
         Dim orgPaperWidth As Integer
         Dim orgMarginLeft As Integer
         Try
-            orgPaperWidth = CInt(clsUtilData.POSReceiptPrinter.PaperWidth)
+            orgPaperWidth = clsUtilData.POSReceiptPrinter.PaperWidth
             orgMarginLeft = clsUtilData.POSReceiptPrinter.MarginLeft
             ' Paper width and left margin are changed only for this print, and the Finally
             ' block puts them back even when printing fails.

@@ -24,7 +24,7 @@ Partial Module POSPrintReceiptModule
     ''' everything is drawn on this single page.
     ''' </summary>
     Private Sub pdocInvoice_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles pdocReceiptInvoice.PrintPage
-        Dim paperWidth As Integer = CInt(POSReceiptPrinter.PaperWidth)
+        Dim paperWidth As Integer = POSReceiptPrinter.PaperWidth
         Dim leftMarginPosition As Integer = POSReceiptPrinter.MarginLeft
         Dim rightMarginPosition As Integer = leftMarginPosition + paperWidth
         Dim leftPosition As Integer
