@@ -36,7 +36,7 @@ Partial Module POSPrintReceiptModule
 
         ' Sale mode 4 adds deposit lines. Only the first row of dtDepositDetail is read, and
         ' an empty table prints 0 for both amounts.
-        If saleMode = 4 Then
+        If saleMode = SyncValue.SaleMode_Type.Deposit Then
             If dtDepositDetail.Rows.Count = 0 Then
                 customerDepositPrice = 0
                 salePriceTotal = 0
