@@ -9,20 +9,20 @@ Partial Module POSPrintReceiptModule
     Friend Sub InsertReceiptProductComponentSummaryIntoList(ByVal clsVariable As ClassGlobalVariable, ByVal transID As Integer, ByVal transComID As Integer, ByVal saleDate As Date, ByVal isTempTable As Boolean)
         Dim dtMainComponent As DataTable = GetMaterialComponentDetailForPrintReceipt(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, saleDate, isTempTable, clsUtilData.POSComputerID)
         Dim strAllData As String, strAmountData As String, intTotalSmallUnit As Decimal, intConvertLargeTotalUnit As Decimal, intLargeSmallRatio As Decimal
-        Dim intLastProductID As Integer = -1, intLastOderDetailID As Integer = -1
+        Dim intLastMaterialID As Integer = -1, intLastOrderDetailID As Integer = -1
         Dim strSmallUnitName As String
         For j As Integer = 0 To dtMainComponent.Rows.Count - 1
             ' A new order detail clears the last material, so a material already printed for
             ' an earlier item is printed again for this one.
-            If intLastOderDetailID <> dtMainComponent.Rows(j)("OrderDetailID") Then intLastProductID = -1 : intLastOderDetailID = dtMainComponent.Rows(j)("OrderDetailID")
+            If intLastOrderDetailID <> dtMainComponent.Rows(j)("OrderDetailID") Then intLastMaterialID = -1 : intLastOrderDetailID = dtMainComponent.Rows(j)("OrderDetailID")
             ' Skips the extra unit-level rows of the material just printed, so each material
             ' gives only one receipt line.
             Do While j < dtMainComponent.Rows.Count
-                If intLastProductID = dtMainComponent.Rows(j)("MaterialID") Then j += 1 Else Exit Do
+                If intLastMaterialID = dtMainComponent.Rows(j)("MaterialID") Then j += 1 Else Exit Do
             Loop
             ' The skip can reach the end of the table, leaving no row to print.
             If j = dtMainComponent.Rows.Count Then Exit For
-            intLastProductID = dtMainComponent.Rows(j)("MaterialID")
+            intLastMaterialID = dtMainComponent.Rows(j)("MaterialID")
             strAllData = dtMainComponent.Rows(j)("MaterialName") & ": "
             intTotalSmallUnit = dtMainComponent.Rows(j)("MaterialAmount")
             If intTotalSmallUnit = 0 Then
@@ -34,8 +34,8 @@ Partial Module POSPrintReceiptModule
                 If intTotalSmallUnit < 0 Then intTotalSmallUnit = intTotalSmallUnit * (-1) : strAmountData = "- " Else strAmountData = ""
                 For i As Integer = j To dtMainComponent.Rows.Count - 1
                     'หาก Product ID ไม่ตรงกัน แสดงว่าเป็น Product อื่น ให้จบการหาค่าของ Product นี้ไป
-                    If dtMainComponent.Rows(i)("MaterialID") <> intLastProductID Or _
-                        dtMainComponent.Rows(i)("OrderDetailID") <> intLastOderDetailID Then Exit For
+                    If dtMainComponent.Rows(i)("MaterialID") <> intLastMaterialID Or _
+                        dtMainComponent.Rows(i)("OrderDetailID") <> intLastOrderDetailID Then Exit For
                     ' Each row of the same material gives one unit level, and the remainder
                     ' carries down to the next row. For example, UnitSmallRatio 1000 and
                     ' UnitLargeRatio 1 give 1000 small units per large unit, so 2500 prints as
