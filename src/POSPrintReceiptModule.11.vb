@@ -198,7 +198,7 @@ Partial Module POSPrintReceiptModule
     End Sub
 
     Public Sub PrintTransactionReceipt(ByVal clsVariable As ClassGlobalVariable, ByVal otherReceiptPrinterName As String, ByVal receiptCopyPrinterName() As String, ByVal printFromEJournal As Boolean)
-        Dim pringIDText As String = "", pringNameText As String = ""
+        Dim printStepText As String = "", printerNameText As String = ""
         Try
             ' The flag is set for the module before any printing starts.
             bolPrintFromEJournal = printFromEJournal
@@ -209,8 +209,8 @@ Partial Module POSPrintReceiptModule
                 Else
                     pdocReceiptInvoice.PrinterSettings.PrinterName = clsUtilData.POSReceiptPrinter.PrinterName
                 End If
-                pringNameText = pdocReceiptInvoice.PrinterSettings.PrinterName
-                pringIDText = "Prepare To Print "
+                printerNameText = pdocReceiptInvoice.PrinterSettings.PrinterName
+                printStepText = "Prepare To Print "
 
                 ' StandardPrintController prints without showing the Windows Forms progress
                 ' dialog.
@@ -219,12 +219,12 @@ Partial Module POSPrintReceiptModule
                 pdocReceiptInvoice.Print()
             Else
 
-                pringIDText = "Print From OPOS"
+                printStepText = "Print From OPOS"
                 ' If OPOS printing fails, the document prints to whichever printer name is
                 ' currently set on it.
                 If Not PrintReceiptFromOPOSPrinter(clsVariable) Then
                     pdocReceiptInvoice.PrintController = New StandardPrintController
-                    pringNameText = pdocReceiptInvoice.PrinterSettings.PrinterName
+                    printerNameText = pdocReceiptInvoice.PrinterSettings.PrinterName
                     pdocReceiptInvoice.DocumentName = "PrintReceipt:" & Format(Now, "ddMMyyy_HHmmss")
                     pdocReceiptInvoice.Print()
                 End If
@@ -238,16 +238,16 @@ Partial Module POSPrintReceiptModule
                 ' loop, the document stays set to the last copy printer tried.
                 If pdocReceiptInvoice.PrinterSettings.IsValid Then
                     pdocReceiptInvoice.PrintController = New StandardPrintController
-                    pringNameText = pdocReceiptInvoice.PrinterSettings.PrinterName
+                    printerNameText = pdocReceiptInvoice.PrinterSettings.PrinterName
                     pdocReceiptInvoice.DocumentName = "PrintReceipt:" & Format(Now, "ddMMyyy_HHmmss")
                     pdocReceiptInvoice.Print()
                 End If
             Next
         Catch ex As Exception
             ' The stage text and printer name show how far printing got before the failure.
-            pringIDText = "PrintTransactionReceipt Failed : " & pringIDText & "(" & pringNameText & ") : " & ex.ToString()
-            clsUtilData.WriteDataToLogFile(pringIDText, ex.ToString)
-            POSDBSQLFront.POSUtilSQL.InsertErrorDetail(clsVariable.POSDBUtil, clsVariable.POSConn, pringIDText)
+            printStepText = "PrintTransactionReceipt Failed : " & printStepText & "(" & printerNameText & ") : " & ex.ToString()
+            clsUtilData.WriteDataToLogFile(printStepText, ex.ToString)
+            POSDBSQLFront.POSUtilSQL.InsertErrorDetail(clsVariable.POSDBUtil, clsVariable.POSConn, printStepText)
             ' The error is logged and stored, then passed on to the caller.
             Throw ex
         End Try
