@@ -237,7 +237,7 @@ Partial Module POSPrintReceiptModule
 
             Dim displayCashAmt As Decimal
             Dim displayAmount As String
-            Dim displayCardNoWithAmoutOneLine As String
+            Dim displayOneLineText As String
             Dim displayLabel As String
             Select Case payment.PayTypeID
                 Case 1
@@ -310,14 +310,14 @@ Partial Module POSPrintReceiptModule
                     displayAmount = Format(payment.Amount, clsUtilData.StringFormat_Price)
                     Select Case payment.PayTypeID
                         Case 6
-                            displayCardNoWithAmoutOneLine = payTypeLabel & " " & displayAmount
+                            displayOneLineText = payTypeLabel & " " & displayAmount
                         Case Else
-                            displayCardNoWithAmoutOneLine = payTypeLabel & " " & payment.PaidByName & " " & displayAmount
+                            displayOneLineText = payTypeLabel & " " & payment.PaidByName & " " & displayAmount
                     End Select
                     ' The fit test includes PaidByName except for type 6. When the text fits,
                     ' one type 18 row is added. When it does not, PaidByName goes on a type 9
                     ' row below, for type 6 as well.
-                    If IsPrintTextInOneLine(clsVariable, displayCardNoWithAmoutOneLine, clsUtilData.POSReceiptProductAndPaymentFont) Then
+                    If IsPrintTextInOneLine(clsVariable, displayOneLineText, clsUtilData.POSReceiptProductAndPaymentFont) Then
                         Select Case payment.PayTypeID
                             Case 6
                             Case Else
@@ -443,8 +443,8 @@ Partial Module POSPrintReceiptModule
                     If isPrintOtherReceiptType <> 1 Then 'else is case print cup receipt printing
                         displayLabel = payment.PaidByName & " : " & payment.CreditCardno
                         displayAmount = Format(payment.Amount, clsUtilData.StringFormat_Price)
-                        displayCardNoWithAmoutOneLine = displayLabel & " " & displayAmount
-                        If IsPrintTextInOneLine(clsVariable, displayCardNoWithAmoutOneLine, clsUtilData.POSReceiptProductAndPaymentFont) Then
+                        displayOneLineText = displayLabel & " " & displayAmount
+                        If IsPrintTextInOneLine(clsVariable, displayOneLineText, clsUtilData.POSReceiptProductAndPaymentFont) Then
                             arrayPOSReceiptData.Add(POSTypeClass.PrintReceiptOrder_Data.NewReceiptData(18, 5, displayLabel, "", displayAmount))
                         Else
                             displayLabel = payment.PaidByName
