@@ -310,7 +310,7 @@ Partial Module POSPrintReceiptModule
 
         ' The ID list is built with a trailing ", ", and Mid drops the last two characters. IDs 12
         ' and 15 give "12, 15, " and then "12, 15". Duplicate promotion IDs stay in the list.
-        Dim dtPriceGroupHeadeFooter As DataTable = PrintReceiptMySQL.GetPromotionHeaderFooter(clsVariable.POSDBUtil, clsVariable.POSConn, Mid(tempStringPromoID, 1, Len(tempStringPromoID) - 2), tempFileName)
+        Dim dtPriceGroupHeaderFooter As DataTable = PrintReceiptMySQL.GetPromotionHeaderFooter(clsVariable.POSDBUtil, clsVariable.POSConn, Mid(tempStringPromoID, 1, Len(tempStringPromoID) - 2), tempFileName)
 
         For i = 0 To dtNextReceiptCoupon.Rows.Count - 1
             arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(7, 5, "", "", ""))
@@ -321,7 +321,7 @@ Partial Module POSPrintReceiptModule
                 arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(17, 5, tempFileName, "", ""))
             End If
 
-            If dtPriceGroupHeadeFooter.Rows.Count <> 0 Then InsertPromotionReceiptHeaderFooterIntoList(clsVariable, dtPriceGroupHeadeFooter, dtNextReceiptCoupon.Rows(i)("CreateFromPromotionID"), 0)
+            If dtPriceGroupHeaderFooter.Rows.Count <> 0 Then InsertPromotionReceiptHeaderFooterIntoList(clsVariable, dtPriceGroupHeaderFooter, dtNextReceiptCoupon.Rows(i)("CreateFromPromotionID"), 0)
 
             If Not IsDBNull(dtNextReceiptCoupon.Rows(i)("CreateVoucherNo")) Then
                 Dim checkPrintBarcodeCoupon As Boolean = False
@@ -344,13 +344,13 @@ Partial Module POSPrintReceiptModule
                 End If
             End If
 
-            If dtPriceGroupHeadeFooter.Rows.Count = 0 Then
+            If dtPriceGroupHeaderFooter.Rows.Count = 0 Then
                 j = 0
             Else
                 ' CreateFromPromotionID is matched against the PriceGroupID column. When a
                 ' promotion has header or footer rows, those rows replace the "received"
                 ' voucher-type line.
-                j = dtPriceGroupHeadeFooter.Select("PriceGroupID = " & dtNextReceiptCoupon.Rows(i)("CreateFromPromotionID")).Count
+                j = dtPriceGroupHeaderFooter.Select("PriceGroupID = " & dtNextReceiptCoupon.Rows(i)("CreateFromPromotionID")).Count
             End If
 
             If j = 0 Then
@@ -363,7 +363,7 @@ Partial Module POSPrintReceiptModule
                 arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(9, 4, POSLanguageFunction.GetLanguageText(24, 69, "วันหมดอายุ") & " " & FormatDateTimeForDisplay(dtNextReceiptCoupon.Rows(i)("ExpireDate"), clsUtilData.StringFormat_PrintReceiptDate, clsUtilData.CurrentCultureString), "", ""))
             End If
 
-            If dtPriceGroupHeadeFooter.Rows.Count <> 0 Then InsertPromotionReceiptHeaderFooterIntoList(clsVariable, dtPriceGroupHeadeFooter, dtNextReceiptCoupon.Rows(i)("CreateFromPromotionID"), 1)
+            If dtPriceGroupHeaderFooter.Rows.Count <> 0 Then InsertPromotionReceiptHeaderFooterIntoList(clsVariable, dtPriceGroupHeaderFooter, dtNextReceiptCoupon.Rows(i)("CreateFromPromotionID"), 1)
 
         Next
 
