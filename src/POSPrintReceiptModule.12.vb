@@ -207,8 +207,7 @@ Partial Module POSPrintReceiptModule
                                             ' CenterText, while e-journal reprints read LeftText,
                                             ' so the two sources keep the logo reference in
                                             ' different fields.
-                                            Dim HeaderLogoData As HeaderLogo_Data = GetHeaderLogoDataFromArrayList(CInt(currentPrintOrderData.CenterText))
-                                            bitMap = HeaderLogoData.HeaderLogo
+                                            bitMap = GetHeaderLogoDataFromArrayList(CInt(currentPrintOrderData.CenterText)).HeaderLogo
                                         Else
                                             bitMap = GetLogoImageForPrintEJournal(currentPrintOrderData.LeftText)
                                         End If
@@ -273,8 +272,7 @@ Partial Module POSPrintReceiptModule
                             Catch ex As Exception
                                 ' Barcode failures are logged and the row is skipped; the rest of
                                 ' the receipt still prints.
-                                Dim Message As String = "Print BarCode Failed : " & ex.ToString
-                                WriteDataToLogFile(Message)
+                                WriteDataToLogFile("Print BarCode Failed : " & ex.ToString)
                             End Try
 
                     End Select
