@@ -213,8 +213,8 @@ Public Class POSReceipt
   ''' </summary>
   Private Function RePrintBillReceipt(transID As Integer, transComID As Integer, transReceiptNumber As String, reprintSaleMode As Integer, noCopy As Integer, langIDForProductName As Integer, rType As PreparePrintReceiptFunction.ReprintType) As Boolean
     Dim i As Integer
-    Dim iReceiptFrmID As Integer
-    Dim ReceiptNo As Integer
+    Dim otherReceiptPrinterID As Integer
+    Dim noOfRePrintBill As Integer
     '//Reprint PTT Redeem Bill
     Dim bolHasRedeemLoyalty As Boolean
 
@@ -231,12 +231,12 @@ Public Class POSReceipt
       Dim printerForSplitPayment As String = ""
 
       '//Prepare data for reprint receipt
-      PrepareDataForRePrintReceipt(clsVariable, transID, transComID, transReceiptNumber, reprintSaleMode, rType, langIDForProductName, ReceiptNo, iReceiptFrmID)
-      ' The receipt form ID returned by the prepare step decides whether an alternate printer is
+      PrepareDataForRePrintReceipt(clsVariable, transID, transComID, transReceiptNumber, reprintSaleMode, rType, langIDForProductName, noOfRePrintBill, otherReceiptPrinterID)
+      ' The printer ID returned by the prepare step decides whether an alternate printer is
       ' used. Zero means the default.
-      If iReceiptFrmID <> 0 Then
+      If otherReceiptPrinterID <> 0 Then
         '//Check cash payment is "Other Receipt Printer", then print to another receipt printer
-        printerForSplitPayment = GetAndCheckValidForOtherReceiptPrinter(clsVariable, iReceiptFrmID)
+        printerForSplitPayment = GetAndCheckValidForOtherReceiptPrinter(clsVariable, otherReceiptPrinterID)
       Else
         printerForSplitPayment = ""
       End If
@@ -256,7 +256,7 @@ Public Class POSReceipt
       '//Save print reprint detail into DB For EJournal
       Select Case rType
         Case PreparePrintReceiptFunction.ReprintType.ReprintReceipt
-          SaveRePrintReceiptDetailForEJournal(clsVariable, transID, transComID, ReceiptNo)
+          SaveRePrintReceiptDetailForEJournal(clsVariable, transID, transComID, noOfRePrintBill)
 
         ' A reprint of the whole transaction saves nothing to the EJournal.
         Case PreparePrintReceiptFunction.ReprintType.ReprintAllTransaction
@@ -287,8 +287,8 @@ Public Class POSReceipt
   End Function
 
   Public Function PrintVoidTransactionReceipt(transID As Integer, transComID As Integer, transReceiptNumber As String, printVoidSaleMode As Integer, langIDForProductName As Integer) As Boolean
-    Dim receiptNo As Integer
-    Dim iPrinterID As Integer
+    Dim noOfRePrintBill As Integer
+    Dim otherReceiptPrinterID As Integer
     '//Reprint PTT Redeem Bill
     Dim bolHasRedeemLoyalty As Boolean
 
@@ -302,13 +302,13 @@ Public Class POSReceipt
 
     If POSShopProperty("PrintFunction") = 0 Then
       '//Prepare data for Print Void receipt
-      PrepareDataForRePrintReceipt(clsVariable, transID, transComID, transReceiptNumber, printVoidSaleMode, PreparePrintReceiptFunction.ReprintType.PrintVoidTransaction, langIDForProductName, receiptNo, iPrinterID)
+      PrepareDataForRePrintReceipt(clsVariable, transID, transComID, transReceiptNumber, printVoidSaleMode, PreparePrintReceiptFunction.ReprintType.PrintVoidTransaction, langIDForProductName, noOfRePrintBill, otherReceiptPrinterID)
 
       Dim printerForSplitPayment As String = ""
 
-      If iPrinterID <> 0 Then
+      If otherReceiptPrinterID <> 0 Then
         '//Check cash payment is "Other Receipt Printer", then print to another receipt printer
-        printerForSplitPayment = GetAndCheckValidForOtherReceiptPrinter(clsVariable, iPrinterID)
+        printerForSplitPayment = GetAndCheckValidForOtherReceiptPrinter(clsVariable, otherReceiptPrinterID)
       Else
         printerForSplitPayment = ""
       End If
@@ -344,19 +344,19 @@ Public Class POSReceipt
 
     ' Rows(0) is read below, so the transaction must exist. An empty result throws.
     dtt = GetTransactionDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, False)
-    Dim iPrinterID As Integer
-    Dim iReceiptFrmID As Integer
+    Dim noOfRePrintBill As Integer
+    Dim otherReceiptPrinterID As Integer
     Dim printerForSplitPayment As String = ""
 
     If POSShopProperty("PrintFunction") = 0 Then
       '//Prepare data for Print Cancel Receipt for create new full tax
-      PrepareDataForRePrintReceipt(clsVariable, transID, transComID, transReceiptNumber, dtt.Rows(0).Item("SaleMode"), PreparePrintReceiptFunction.ReprintType.CancelReceiptForNewFullTax, POSPrintProductNameLangIDInReceipt, iPrinterID, iReceiptFrmID)
+      PrepareDataForRePrintReceipt(clsVariable, transID, transComID, transReceiptNumber, dtt.Rows(0).Item("SaleMode"), PreparePrintReceiptFunction.ReprintType.CancelReceiptForNewFullTax, POSPrintProductNameLangIDInReceipt, noOfRePrintBill, otherReceiptPrinterID)
 
       ' When this is False nothing is printed, but the EJournal entry below is still saved.
       If printReceiptToPrinter = True Then
-        If iReceiptFrmID <> 0 Then
+        If otherReceiptPrinterID <> 0 Then
           '//Check cash payment is "Other Receipt Printer", then print to another receipt printer
-          printerForSplitPayment = GetAndCheckValidForOtherReceiptPrinter(clsVariable, iReceiptFrmID)
+          printerForSplitPayment = GetAndCheckValidForOtherReceiptPrinter(clsVariable, otherReceiptPrinterID)
         Else
           printerForSplitPayment = ""
         End If
