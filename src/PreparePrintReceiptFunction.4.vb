@@ -29,12 +29,12 @@ Partial Module PreparePrintReceiptFunction
 
         ' Only the PDS include/exclude VAT and service-charge form reads promotions from the
         ' export-sale tables below. Every other form uses the normal order-promotion tables.
-        Dim BillFormType As Boolean = False
+        Dim isExportSaleCalType As Boolean = False
         Select Case clsVariable.receiptFormat.ReceiptFormType
             Case ReceiptFormat_Data.ReceiptPrintFormType.PDS_PrintSalePriceIncludeExcludeVATAndSC
-                BillFormType = True
+                isExportSaleCalType = True
             Case Else
-                BillFormType = False
+                isExportSaleCalType = False
         End Select
 
         Dim balanceAmount As Decimal
@@ -44,7 +44,7 @@ Partial Module PreparePrintReceiptFunction
         Dim paymentExchangeRate As Decimal
         Dim paymentMainCurrencyRatio As Decimal
         Dim transTotalExemptVAT As Decimal
-        Dim TotalRealAmountFor0VATProduct As Decimal = 0
+        Dim totalSalePrice As Decimal = 0
         Dim transactionDetail As DataTable
         Dim depositTransactionDetail As DataTable
         Dim deleteOrderAfterPrintBillDetail As DataTable
@@ -75,7 +75,7 @@ Partial Module PreparePrintReceiptFunction
         Dim isPrintTableName As Boolean
         Dim tableNameString As String
         Dim transactionNameString As String
-        Dim bBillDetailReferenceNoText As String
+        Dim billDetailReferenceNoText As String
         Dim deleteOrderPropertyText As String
         Dim isPrintOtherReceiptType As Integer
         Dim isPrintOtherReceiptAsNormal As Integer
@@ -88,7 +88,7 @@ Partial Module PreparePrintReceiptFunction
         Dim reprintDateTime As String
         Dim saleModeText As String
         Dim voidReasonText As String
-        Dim reasonID As Integer
+        Dim printPayTypeID As Integer
         Dim extPriceGroupID As String
         Dim extPaySelectID As String
         Dim payTypeIDList As String
@@ -98,13 +98,13 @@ Partial Module PreparePrintReceiptFunction
         Dim isNoRoundFromShop As Integer
         Dim transReceiptStaffCode As String
         Dim transReceiptStaffName As String
-        Dim deliveryAddress_ReferenceNo As String
+        Dim printBillReferenceNo As String
         Dim referenceNoText As String
         Dim orderNo As String
         Dim minBuffetTime As Integer = 0
         Dim isChargeToRoom As Boolean
         Dim isPaymentFuncExist As Boolean
-        Dim isTELROMEXPayment As Boolean
+        Dim isPaymentInThisPass As Boolean
 
         productDisplayOption = pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.ReceiptProductDisplayOption, 0)
         ' When this property is set, the reprint carries no receipt number. The blank value also
@@ -114,7 +114,7 @@ Partial Module PreparePrintReceiptFunction
         End If
 
         ' Deleted-after-bill orders are read only when the property is on. Otherwise an empty
-        ' table keeps the footer check at 885 from printing anything.
+        ' table keeps the footer check from printing anything.
         If pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.PrintDeleteOrderAfterPrintBillDetail, 0) = 1 Then
             deleteOrderPropertyText = pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.PrintDeleteOrderAfterPrintBillDetail, 0)
             deleteOrderAfterPrintBillDetail = PrintReceiptMySQL.GetDeleteOrderAfterPrintBillDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, langIDForProductName, deleteOrderPropertyText)
@@ -216,9 +216,9 @@ Partial Module PreparePrintReceiptFunction
             If pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.ExtractMemberTextFileSetting, 0) <> 0 Then
                 ' The bill-detail reference text is built only when the extract-member-text-file
                 ' setting is non-zero.
-                bBillDetailReferenceNoText = GenerateReferenceNoForBillDetail(CInt(transactionDetail.Rows(0).Item("BillDetailReferenceNo")), CStr(transactionDetail.Rows(0).Item("NoPrintBillDetail")))
+                billDetailReferenceNoText = GenerateReferenceNoForBillDetail(CInt(transactionDetail.Rows(0).Item("BillDetailReferenceNo")), CStr(transactionDetail.Rows(0).Item("NoPrintBillDetail")))
             Else
-                bBillDetailReferenceNoText = ""
+                billDetailReferenceNoText = ""
             End If
 
             isPrintOtherReceiptType = 0
@@ -468,19 +468,19 @@ Partial Module PreparePrintReceiptFunction
             End If
 
             ' With the member text file export on, the reference number can print only in the
-            ' delivery/reference slot, and only when the export setting asks for it. Without the
+            ' bill reference slot, and only when the export setting asks for it. Without the
             ' export it prints as the plain reference text. At most one of the two strings is
             ' non-empty.
             If Not FrontUtil.clsUtilData.POSExportMemberTextFileWhenFinishPayment = 0 Then 'using extract member text file
-                deliveryAddress_ReferenceNo = pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.ExtractMemberTextFileSetting, "")
-                If POSTypeClass.Data_ExportMemberTextFileIndoSetting.IsPrintBillReferenceInReceipt(deliveryAddress_ReferenceNo) = True Then
-                    deliveryAddress_ReferenceNo = transactionDetail.Rows(0).Item("ReferenceNo")
+                printBillReferenceNo = pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.ExtractMemberTextFileSetting, "")
+                If POSTypeClass.Data_ExportMemberTextFileIndoSetting.IsPrintBillReferenceInReceipt(printBillReferenceNo) = True Then
+                    printBillReferenceNo = transactionDetail.Rows(0).Item("ReferenceNo")
                 Else
-                    deliveryAddress_ReferenceNo = ""
+                    printBillReferenceNo = ""
                 End If
                 referenceNoText = ""
             Else
-                deliveryAddress_ReferenceNo = ""
+                printBillReferenceNo = ""
                 referenceNoText = transactionDetail.Rows(0).Item("ReferenceNo")
             End If
 
@@ -500,7 +500,7 @@ Partial Module PreparePrintReceiptFunction
             End Select
 
             Call InsertReceiptNoAndCustomerDetailIntoDataTable(clsVariable, _
-                                           mainComputerProperty, reprintDateTime, True, transactionReceiptNo, bBillDetailReferenceNoText, deliveryAddress_ReferenceNo, _
+                                           mainComputerProperty, reprintDateTime, True, transactionReceiptNo, billDetailReferenceNoText, printBillReferenceNo, _
                                            referenceNoText, orderNo, transReceiptStaffCode, _
                                            transReceiptStaffName, CInt(transactionDetail.Rows(0).Item("OpenStaffID")), transactionNameString, CInt(transactionDetail.Rows(0).Item("MemberDiscountID")), _
                                            CInt(transactionDetail.Rows(0).Item("StaffDiscountID")), FrontUtil.clsUtilData.POSCurrentInterface, isPrintTableName, tableNameString, noOfCustomer, noOfCustomerWhenOpen, _
@@ -555,7 +555,7 @@ Partial Module PreparePrintReceiptFunction
                             Case ReceiptFormat_Data.ReceiptPrintFormType.Philippines_SCDDiscount
                                 promotionDetail = New DataTable
                             Case Else
-                                If BillFormType = False Then
+                                If isExportSaleCalType = False Then
                                     promotionDetail = PrintReceiptMySQL.GetPromotionForEachOrderForPrint(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, False)
                                 Else
                                     promotionDetail = PrintReceiptMySQL.GetPromotionForEachOrderForPrintFromExportSale(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, False)
@@ -573,7 +573,7 @@ Partial Module PreparePrintReceiptFunction
                                 promotionSummaryDetail = PrintReceiptMySQL.GetPromotionNameInExportSaleOrderPromotionDetailForDisplaySummary(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, "", False, clsVariable.receiptFormat.ReceiptFormType)
 
                             Case Else
-                                If BillFormType = False Then
+                                If isExportSaleCalType = False Then
                                     promotionSummaryDetail = POSDBSQLFront.POSManagePriceAndDiscountSQL.GetPromotionNameInOrderPromotionDetailForDisplaySummary(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, "", False)
                                 Else
                                     promotionSummaryDetail = PrintReceiptMySQL.GetPromotionNameInExportSaleOrderPromotionDetailForDisplaySummary(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, "", False, clsVariable.receiptFormat.ReceiptFormType)
@@ -676,28 +676,28 @@ Partial Module PreparePrintReceiptFunction
                                                        CDec(transactionDetail.Rows(0).Item("ServiceChargeVAT")), CDec(transactionDetail.Rows(0).Item("ServiceChargePercent")), _
                                                        transTotalExemptVAT, otherIncomeDetail, CDec(transactionDetail.Rows(0).Item("VATPercent")), noOfBuffetNoAmountProduct, _
                                                        True, noOf_BookRecord, productDisplayOption, isPrintOtherReceiptType, _
-                                                       TotalRealAmountFor0VATProduct, minBuffetTime, _
+                                                       totalSalePrice, minBuffetTime, _
                                                        CInt(FrontUtil.clsUtilData.POSComputerProperty("ShortenBillWhenCheckbill")), isNoRoundFromShop)
 
             'Exchange Currency Receipt
             If FrontUtil.clsUtilData.POSExchangeCurrncyFeature And FrontUtil.clsUtilData.POSExchangeConfig.PrintTotalPriceInReceipt Then
                 Dim dtShopMultiCurrency As DataTable
-                Dim currencystr2 As String = ""
+                Dim fromCurrencyIDList As String = ""
                 ' Collects the currency IDs of cash payments made in a foreign currency, each
                 ' followed by ", ". The same ID can appear more than once. Rates are looked up for
                 ' the POS current date, not the sale date.
                 For i = 0 To paymentDetail.Rows.Count - 1
                     If paymentDetail.Rows(i).Item("PayTypeID") = PayType.PayByCash Then
                         If paymentDetail.Rows(i).Item("FromCurrencyID") <> currencyID.ThisCountry Then
-                            currencystr2 &= paymentDetail.Rows(i).Item("FromCurrencyID") & ", "
+                            fromCurrencyIDList &= paymentDetail.Rows(i).Item("FromCurrencyID") & ", "
                         End If
                     End If
                 Next
                 ' The lookup and total lines run only when at least one foreign-currency cash
                 ' payment exists. The trailing ", " is cut before the call.
-                If currencystr2 <> "" Then
-                    dtShopMultiCurrency = POSDBSQLFront.POSUtilSQL.GetExchangeCurrencyDetail(clsVariable.POSDBUtil, clsVariable.POSConn, FrontUtil.clsUtilData.POSShopID, pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(FrontUtil.clsUtilData.POSCurrentDate), Mid(currencystr2, 1, Len(currencystr2) - 2))
-                    Call InsertTotalPriceForEachCurrencyExchangeRateIntoDataTable(clsVariable, TotalRealAmountFor0VATProduct, dtShopMultiCurrency)
+                If fromCurrencyIDList <> "" Then
+                    dtShopMultiCurrency = POSDBSQLFront.POSUtilSQL.GetExchangeCurrencyDetail(clsVariable.POSDBUtil, clsVariable.POSConn, FrontUtil.clsUtilData.POSShopID, pRoMiSeUtil.pRoMiSeUtil.FormatDateForMySQL(FrontUtil.clsUtilData.POSCurrentDate), Mid(fromCurrencyIDList, 1, Len(fromCurrencyIDList) - 2))
+                    Call InsertTotalPriceForEachCurrencyExchangeRateIntoDataTable(clsVariable, totalSalePrice, dtShopMultiCurrency)
                 End If
             End If
 
@@ -728,7 +728,7 @@ Partial Module PreparePrintReceiptFunction
             paymentAdditionalDetail = New DataTable
             Dim isMemberOrStaffEDCRedeemPoint As Boolean = False
             Dim isPTTEDCRedeemPoint As Boolean = False
-            Dim payIDHasFunction As Integer = -1
+            Dim indexCash As Integer = -1
             ' The pay-function list starts empty, with length 0, and grows by one for each new
             ' function ID.
             Dim payFuncIDList(-1) As Integer
@@ -758,21 +758,21 @@ Partial Module PreparePrintReceiptFunction
                     ' first pass keeps the non-TELROMEX rows and the second pass keeps the rest.
                     If tmp_counter = 0 Then
                         If FrontUtil.clsUtilData.POSPTTProperty.HasLoyaltyFeature = False Then
-                            isTELROMEXPayment = True
+                            isPaymentInThisPass = True
                         Else
-                            isTELROMEXPayment = Not IsTELROMEXPaymentType(paymentDetail.Rows(jj))
+                            isPaymentInThisPass = Not IsTELROMEXPaymentType(paymentDetail.Rows(jj))
                         End If
                     Else
-                        isTELROMEXPayment = IsTELROMEXPaymentType(paymentDetail.Rows(jj))
+                        isPaymentInThisPass = IsTELROMEXPaymentType(paymentDetail.Rows(jj))
                     End If
 
-                    If isTELROMEXPayment = True Then
-                        ' reasonID starts as the row's PayTypeID. It may be replaced below by an
+                    If isPaymentInThisPass = True Then
+                        ' printPayTypeID starts as the row's PayTypeID. It may be replaced below by an
                         ' EDC code (1300, 1301, 1136, 1137, 1138) or by the smart card type. The
                         ' cash test further down and the printed payment type both use this final
                         ' value, not PayTypeID.
-                        reasonID = CInt(paymentDetail.Rows(jj).Item("PayTypeID"))
-                        payTypeIDList = payTypeIDList & reasonID & ", "
+                        printPayTypeID = CInt(paymentDetail.Rows(jj).Item("PayTypeID"))
+                        payTypeIDList = payTypeIDList & printPayTypeID & ", "
                         If IsDBNull(paymentDetail.Rows(jj).Item("DisplayName")) Then
                             paymentDetail.Rows(jj).Item("DisplayName") = ""
                         End If
@@ -814,32 +814,32 @@ Partial Module PreparePrintReceiptFunction
                                 If isChargeToRoom = False Then
                                     ' For non-room payments, the card text depends on where the
                                     ' EDC data came from. Several wallet and card types replace
-                                    ' reasonID and take their label from PaidByName.
+                                    ' printPayTypeID and take their label from PaidByName.
                                     Select Case paymentDetail.Rows(jj).Item("IsFromEDC")
                                         Case EDCStatus.EDCStatus_Initail
                                             payCreditCardNoForPrintBill = ""
                                         Case EDCStatus.EDCStatus_Response
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("CreditCardNo") & " : " & paymentDetail.Rows(jj).Item("CardHolderName")
                                         Case EDCStatus.EDCStatus_GrabWallet, EDCStatus.EDCStatus_Travel_PayleasyPayment, EDCStatus.EDCStatus_TCP_CSC, EDCStatus.EDCStatus_TCP_Family_Card
-                                            reasonID = 1300
+                                            printPayTypeID = 1300
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("CreditcardNo")
                                             voidReasonText = paymentDetail.Rows(jj).Item("PaidByName")
                                         Case EDCStatus.EDCStatus_TCP_SmartBuySmartGamauMember 'SmartBuy_SmartGammaMember : 14
-                                            reasonID = 1301
+                                            printPayTypeID = 1301
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("CreditcardNo")
                                             voidReasonText = paymentDetail.Rows(jj).Item("PaidByName")
                                         Case EDCStatus.EDCStatus_UOBEasyCard 'UOBLog : 15
-                                            reasonID = 1136
+                                            printPayTypeID = 1136
                                             If IsDBNull(paymentDetail.Rows(jj).Item("CardHolderName")) Then
                                                 paymentDetail.Rows(jj).Item("CardHolderName") = ""
                                             End If
 
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("CreditcardNo") & "|" & paymentDetail.Rows(jj).Item("CardHolderName")
                                         Case EDCStatus.EDCStatus_UOBHomeCard 'UOBLog : 16
-                                            reasonID = 1137
+                                            printPayTypeID = 1137
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("CreditcardNo") & "|" & paymentDetail.Rows(jj).Item("PaidByName")
                                         Case EDCStatus.EDCStatus_KrungsriCard ' 17
-                                            reasonID = 1138
+                                            printPayTypeID = 1138
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("CreditcardNo") & "|" & paymentDetail.Rows(jj).Item("PaidByName")
                                         Case Else
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("PaidByName")
@@ -876,13 +876,13 @@ Partial Module PreparePrintReceiptFunction
 
                         ' And binds tighter than AndAlso, so the display-name lookup runs only
                         ' when the row is not a smart-card pay type and its SmartCardType is
-                        ' non-zero. When the lookup applies, the label and reasonID come from the
+                        ' non-zero. When the lookup applies, the label and printPayTypeID come from the
                         ' smart card type and the card-type text is cleared.
                         ' paymentAdditionalDetail is read after the call.
                         If paymentDetail.Rows(jj).Item("PayTypeID") <> PayType.PayBySmartCard And paymentDetail.Rows(jj).Item("SmartCardType") <> 0 AndAlso _
                             PrintReceiptMySQL.IsDisplayNameFromOriginalPayment(clsVariable.POSDBUtil, clsVariable.POSConn, CInt(paymentDetail.Rows(jj).Item("SmartCardType"))) = True Then 'prevent the duplicate name when default paymentName = ''
                             voidReasonText = PrintReceiptMySQL.GetPaymentDisplayName(clsVariable.POSDBUtil, clsVariable.POSConn, CInt(paymentDetail.Rows(jj).Item("SmartCardType")), paymentAdditionalDetail)
-                            reasonID = CInt(paymentDetail.Rows(jj).Item("SmartCardType"))
+                            printPayTypeID = CInt(paymentDetail.Rows(jj).Item("SmartCardType"))
                             extPaySelectID = ""
                             If paymentAdditionalDetail.Rows.Count <> 0 Then
                                 If paymentDetail.Columns.Contains("IsDisplayCashChange") Then
@@ -890,15 +890,15 @@ Partial Module PreparePrintReceiptFunction
                                 End If
                             End If
                         End If
-                        ' Only rows whose final reasonID is cash add their numeric ChequeNumber to
-                        ' balanceAmount. payIDHasFunction ends up holding the index of the last
+                        ' Only rows whose final printPayTypeID is cash add their numeric ChequeNumber to
+                        ' balanceAmount. indexCash ends up holding the index of the last
                         ' cash row, or -1 if there is none. For other rows, a numeric ChequeNumber
                         ' is summed into totalChequeAmount only when IsDisplayCashChange is 1.
-                        If reasonID = PayType.PayByCash Then 'Cash
+                        If printPayTypeID = PayType.PayByCash Then 'Cash
                             If IsNumeric(paymentDetail.Rows(jj).Item("ChequeNumber")) Then
                                 balanceAmount = balanceAmount + CDec(paymentDetail.Rows(jj).Item("ChequeNumber"))
                             End If
-                            payIDHasFunction = jj
+                            indexCash = jj
                         ElseIf paymentDetail.Columns.Contains("IsDisplayCashChange") AndAlso (IsNumeric(paymentDetail.Rows(jj).Item("ChequeNumber")) And paymentDetail.Rows(jj).Item("IsDisplayCashChange") = 1) Then
                             'Display Real Cash Change
                             totalChequeAmount = totalChequeAmount + CDec(paymentDetail.Rows(jj).Item("ChequeNumber"))
@@ -946,7 +946,7 @@ Partial Module PreparePrintReceiptFunction
 
                         'Print Payment
                         Call PrintPaymentDetail_Data.InsertPrintPaymentDataIntoList( _
-                             paymentDataList, reasonID, paymentDetail.Rows(jj).Item("DisplayName"), _
+                             paymentDataList, printPayTypeID, paymentDetail.Rows(jj).Item("DisplayName"), _
                              paymentDetail.Rows(jj).Item("Amount"), voidReasonText, payCreditCardNoForPrintBill, extPaySelectID, _
                              paymentDetail.Rows(jj).Item("SmartCardID"), paymentDetail.Rows(jj).Item("PaymentVAT"), _
                              additionalCurrencyID, paymentOriginalAmount, _
@@ -975,11 +975,11 @@ Partial Module PreparePrintReceiptFunction
                 ' Sale mode 4 prints its payments against the deposit record. Other modes also
                 ' print the average per customer.
                 Case 4
-                    Call InsertReceiptPaymentDetailForDepositTransactionIntoDataTable(clsVariable, depositTransactionDetail, paymentDataList, payIDHasFunction, _
+                    Call InsertReceiptPaymentDetailForDepositTransactionIntoDataTable(clsVariable, depositTransactionDetail, paymentDataList, indexCash, _
                                                                                         balanceAmount, totalChequeAmount, FrontUtil.clsUtilData.POSPrintReceiptFromOPOS)
                 Case Else
                     Call InsertReceiptPaymentDetailAndAveragePerCustomerIntoDataTable(clsVariable, CInt(transactionDetail.Rows(0).Item("ShopID")), _
-                                                                                     CDate(transactionDetail.Rows(0).Item("SaleDate")), paymentDataList, payIDHasFunction, _
+                                                                                     CDate(transactionDetail.Rows(0).Item("SaleDate")), paymentDataList, indexCash, _
                                                                                      balanceAmount, totalChequeAmount, _
                                                                         noOfCustomer, CDec(transactionDetail.Rows(0).Item("VATPercent")), FrontUtil.clsUtilData.POSPrintReceiptFromOPOS, isPrintOtherReceiptType)
             End Select
