@@ -82,7 +82,7 @@ Partial Module PreparePrintReceiptFunction
         ' The bill detail reference number is built only when program property 82 is nonzero. A
         ' bill detail print uses the caller's printBillDetailNo, while a receipt uses the count
         ' stored on the transaction.
-        If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 82, 0) <> 0 Then
+        If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.ExtractMemberTextFileSetting, 0) <> 0 Then
             If printAtPayBill = False Then
                 billDetailReferenceNo = GenerateReferenceNoForBillDetail(transDetail.BillDetailReferenceNo, printBillDetailNo)
             Else
@@ -98,7 +98,7 @@ Partial Module PreparePrintReceiptFunction
             ' POS language 2 prints product names with language ID 0; any other POS language ID is
             ' used as it is.
             Select Case FrontUtil.POSLanguageFunction.POSLangID
-                Case 2
+                Case ProductLanguage.English
                     langIDForProductName = 0 'English
                 Case Else
                     langIDForProductName = FrontUtil.POSLanguageFunction.POSLangID
@@ -108,7 +108,7 @@ Partial Module PreparePrintReceiptFunction
 
         Dim programPropertyTextValue As String
 
-        Dim noReOrderProductInTransaction As Integer = GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 21, 0)
+        Dim productDisplayOption As Integer = GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.ReceiptProductDisplayOption, 0)
 
         Dim printCardReceiptFunctionPayType As Integer
         Dim arrayPaymentDetailIndexForPrintCardReceiptFunction As Integer 'array index of arrayPaymentDetailForPrint ,that is use when Print Cash ,Cheque,Coupon,Service Charge (run after all paytype for print cash change that not include service charge)
@@ -134,13 +134,13 @@ Partial Module PreparePrintReceiptFunction
         End If
 
         ' When program property 4 is 1, the receipt number is blanked, so none prints.
-        If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 4, 0) = 1 Then
+        If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.NotPrintReceiptNoInReprint, 0) = 1 Then
             transactionReceiptNo = ""
         End If
 
         Dim dtDeleteOrderAfterPrintBillDetail As New DataTable
-        If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 69, 0) = 1 Then
-            programPropertyTextValue = GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, 69, 0)
+        If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintDeleteOrderAfterPrintBillDetail, 0) = 1 Then
+            programPropertyTextValue = GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintDeleteOrderAfterPrintBillDetail, 0)
             dtDeleteOrderAfterPrintBillDetail = PrintReceiptMySQL.GetDeleteOrderAfterPrintBillDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, langIDForProductName, programPropertyTextValue)
         End If
 
@@ -203,7 +203,7 @@ Partial Module PreparePrintReceiptFunction
         ' For deposit transactions (sale mode 4), the totals in row 0 are overwritten with the
         ' deposit's figures when a deposit row exists. The product and discount lines later read
         ' these columns, so they print the deposit amounts.
-        If transDetail.SaleMode = 4 Then
+        If transDetail.SaleMode = SaleMode.Deposit Then
             dtDepositTransactionDetail = POSDBSQLFront.POSManageTransaction.GetDepositTransactionDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID)
             If dtDepositTransactionDetail.Rows.Count <> 0 Then
                 ' Row 0 is read without a count check, so the transaction row must exist. At this
@@ -246,7 +246,7 @@ Partial Module PreparePrintReceiptFunction
 
             'print table zone name;
             If isPrintTableName = True Then
-                If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 20, 0) = 1 Then
+                If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintTableZoneAtTopOfHeader, 0) = 1 Then
                     InsertReceiptTableZoneAtTopOfHeaderIntoDataTable(PrintReceiptMySQL.GetTableZoneName(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TableID))
                 End If
             Else
@@ -269,7 +269,7 @@ Partial Module PreparePrintReceiptFunction
             ' For delivery (sale mode 3) the address prints exactly once. Property 1063 = 1 puts
             ' it here, above the date line; any other value puts it after the receipt number
             ' block.
-            If transDetail.SaleMode = 3 AndAlso GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 1063, 0) = 1 Then
+            If transDetail.SaleMode = SaleMode.Delivery AndAlso GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintDeliveryAddressAtFooter, 0) = 1 Then
                 'Insert Delivery address detail 
                 InsertDeliveryAddressDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, isCheckTransactionInFront)
             End If
@@ -278,14 +278,14 @@ Partial Module PreparePrintReceiptFunction
             ' 1 prints the date, the open time and the current server time; for example, a table
             ' opened at 18:05 and printed at 19:40 shows "18:05 - 19:40" after the date. 2 prints
             ' only the sale date. Any other value prints the current server date and time.
-            If printOpenTimeInReceipt = 1 Then
+            If printOpenTimeInReceipt = PrnOpenDateTimeType.PrintOpenTimeAndPayTime Then
                 curDateTime = POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(clsVariable.POSDBUtil, clsVariable.POSConn)
                 programPropertyTextValue = pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForDisplay(curDateTime, FrontUtil.clsUtilData.StringFormat_PrintReceiptDate, FrontUtil.clsUtilData.CurrentCultureString) & " " & _
                                             pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForDisplay(transDetail.OpenTime, FrontUtil.clsUtilData.StringFormat_Time, FrontUtil.clsUtilData.CurrentCultureString) & _
                                             " - " & _
                                             pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForDisplay(curDateTime, FrontUtil.clsUtilData.StringFormat_Time, FrontUtil.clsUtilData.CurrentCultureString)
 
-            ElseIf printOpenTimeInReceipt = 2 Then
+            ElseIf printOpenTimeInReceipt = PrnOpenDateTimeType.PrintSaleDate Then
                 programPropertyTextValue = pRoMiSeUtil.pRoMiSeUtil.FormatDateTimeForDisplay(transSaleDate, FrontUtil.clsUtilData.StringFormat_PrintReceiptDate, FrontUtil.clsUtilData.CurrentCultureString)
 
             Else
@@ -301,7 +301,7 @@ Partial Module PreparePrintReceiptFunction
             ' Exactly one of the bill reference number and the export invoice number can carry a
             ' value; the other is always "".
             If FrontUtil.clsUtilData.POSExportMemberTextFileWhenFinishPayment <> 0 Then
-                printBillReferenceNo = GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, 82, "")
+                printBillReferenceNo = GetProgramPropertyTextValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.ExtractMemberTextFileSetting, "")
                 If Data_ExportMemberTextFileIndoSetting.IsPrintBillReferenceInReceipt(printBillReferenceNo) = True Then
                     printBillReferenceNo = dtTransDetail.Rows(0)("ReferenceNo")
                 Else
@@ -313,7 +313,7 @@ Partial Module PreparePrintReceiptFunction
                 printExportInvoiceNo = dtTransDetail.Rows(0)("ReferenceNo")
             End If
 
-            If FrontUtil.clsUtilData.POSExportToOtherSystem.ExportForSystemType = 3 Then
+            If FrontUtil.clsUtilData.POSExportToOtherSystem.ExportForSystemType = ExportDataToOtherSystemType.ExportForAOSystem Then
                 referenceNoToPrintInReceipt = PrintReceiptMySQL.GetAOTRCCode(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, 2)
             Else
                 referenceNoToPrintInReceipt = ""
@@ -328,21 +328,21 @@ Partial Module PreparePrintReceiptFunction
                                                           printBillDetailNo, printBillDetailStaffCode, printBillDetailStaffFirstName, transDetail.SaleMode, dtHistoryOfPrintBillDetail, dtReasonOrderDetail, transDetail.BeginTime, transDetail.EndTime, False)
 
             Select Case transDetail.SaleMode
-                Case 4
+                Case SaleMode.Deposit
                     Dim dtTransactionDeliveryDetail As DataTable
                     'Display Customer Name, Pickup, Delivery date 
                     dtTransactionDeliveryDetail = PrintReceiptMySQL.GetTransactionDeliveryDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, FrontUtil.POSLanguageFunction.POSLangID, isCheckTransactionInFront)
                     InsertDepositDetailIntoDataTable(clsVariable, clsVariable.POSCustomerData.szCustomerFullName, PrintReceiptMySQL.GetDepositPickupDateTime(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, isCheckTransactionInFront), dtTransactionDeliveryDetail)
-                Case 3
+                Case SaleMode.Delivery
                     ' This is the counterpart of the earlier delivery address branch; the two
                     ' conditions are exclusive.
-                    If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 1063, 0) <> 1 Then
+                    If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintDeliveryAddressAtFooter, 0) <> 1 Then
                         'Insert Delivery address detail 
                         InsertDeliveryAddressDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID, isCheckTransactionInFront)
                     End If
             End Select
 
-            If transDetail.TransactionAddtionalType = 1 Then
+            If transDetail.TransactionAddtionalType = TransactionAdditionalTypeEnum.CAC_CounterService Then
                 'insert counter service detail into datatable
                 CAC_InsertCounterServiceInvoiceDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID)
             End If
@@ -469,16 +469,16 @@ Partial Module PreparePrintReceiptFunction
                     For i As Int16 = 0 To dtPromotion.Rows.Count - 1
                         seqAllPromotion &= dtPromotion.Rows(i)("PriceGroupID") & ", "
                     Next
-                    If FrontUtil.clsUtilData.POSShopProperty("PrintSummaryEachPromotionDetailInBill") = 0 Then
+                    If FrontUtil.clsUtilData.POSShopProperty("PrintSummaryEachPromotionDetailInBill") = PrintPromotionName.DoNotPrintSummaryOfPromotion Then
                         dtPromotion = New DataTable
                     End If
 
                     'get Raw Data For print ProductGroup Summary
-                    If FrontUtil.clsUtilData.POSShopProperty("PrintSummaryProductGroupInBill") <> 0 Then
+                    If FrontUtil.clsUtilData.POSShopProperty("PrintSummaryProductGroupInBill") <> PrintProductGroup.NoPrintProductGroup Then
                         ' Company 5 reads the product group summary as an export invoice (billType
                         ' 1); every other company uses the bill detail and check bill form (0).
                         Dim billType As Integer '0 = billDetailAndCheckBill,1 = Export Invoice
-                        If FrontUtil.clsUtilData.POSMainSystemCompany = 5 Then
+                        If FrontUtil.clsUtilData.POSMainSystemCompany = MainSystemForCompany.MOD_WelveVel Then
                             billType = 1
                         Else
                             billType = 0
@@ -489,7 +489,7 @@ Partial Module PreparePrintReceiptFunction
 
                     ' -1 is passed when order book recording is off. The count is narrowed with
                     ' CShort, so it must fit in a Short.
-                    If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 11, 0) = 1 And _
+                    If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintRecordInOrderBookAtFooter, 0) = 1 And _
                         FrontUtil.clsUtilData.POSComputerProperty("RecordInOrderBook") <> 0 Then
                         noOfRecordInOrderBook = CShort(PrintReceiptMySQL.GetNoOfBookRecordForPrintReceipt(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, "", isCheckTransactionInFront))
                     Else
@@ -498,7 +498,7 @@ Partial Module PreparePrintReceiptFunction
 
                     dtPayByVoucherDetail = PrintReceiptMySQL.GetPayByVoucherDetail(clsVariable.POSDBUtil, clsVariable.POSConn, FrontUtil.clsUtilData.dtPayByVoucherField, transDetail.TransactionID, transDetail.ComputerID, isCheckTransactionInFront)
 
-                    If transDetail.SaleMode = 4 Then
+                    If transDetail.SaleMode = SaleMode.Deposit Then
                         dtDepositOtherIncomeDetail = POSDBSQLFront.POSManageTransaction.ListDepositOtherIncomeDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID)
                     Else
                         dtDepositOtherIncomeDetail = POSDBSQLFront.POSManageTransaction.ListOtherIncomeDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, isCheckTransactionInFront)
@@ -572,12 +572,12 @@ Partial Module PreparePrintReceiptFunction
 
             'IncludeNoneProduct
             '=============================
-            Dim totalDiscountPct_NotIncludeNonProduct As Decimal
+            Dim transTotalExemptVAT As Decimal
             ' When the TransactionExemptVAT column is absent, 0 is passed.
             If dtTransDetail.Columns.Contains("TransactionExemptVAT") = True Then
-                totalDiscountPct_NotIncludeNonProduct = dtTransDetail.Rows(0)("TransactionExemptVAT")
+                transTotalExemptVAT = dtTransDetail.Rows(0)("TransactionExemptVAT")
             Else
-                totalDiscountPct_NotIncludeNonProduct = 0
+                transTotalExemptVAT = 0
             End If
 
             'Insert productDetail into DataTable
@@ -586,7 +586,7 @@ Partial Module PreparePrintReceiptFunction
                                                                dtPayByVoucherDetail, transDetail.TransactionDiscountDetail.OtherPercentDiscount, transDetail.TransactionDiscountDetail.OtherAmountDiscount, _
                                                                dtTransDetail.Rows(0)("TransactionExcludeVAT"), dtTransDetail.Rows(0)("ServiceCharge"), dtTransDetail.Rows(0)("ServiceChargeVAT"), _
                                                                CType(FrontUtil.clsUtilData.POSShopProperty("ServiceCharge"), Decimal), _
-                                                               totalDiscountPct_NotIncludeNonProduct, dtDepositOtherIncomeDetail, FrontUtil.clsUtilData.POSShopVAT, noAmountProductInBuffetProduct, printAtPayBill, noOfRecordInOrderBook, noReOrderProductInTransaction, printCardReceiptFunctionPayType, totalgrandTotalPrice_Normal, minBuffetTime, shortenBillWhenCheckbill, isUseNoRoudingPriceForPayment)
+                                                               transTotalExemptVAT, dtDepositOtherIncomeDetail, FrontUtil.clsUtilData.POSShopVAT, noAmountProductInBuffetProduct, printAtPayBill, noOfRecordInOrderBook, productDisplayOption, printCardReceiptFunctionPayType, totalgrandTotalPrice_Normal, minBuffetTime, shortenBillWhenCheckbill, isUseNoRoudingPriceForPayment)
 
             If printAtPayBill = False Then
 
@@ -603,7 +603,7 @@ Partial Module PreparePrintReceiptFunction
                     ' printed.
                     Dim fromCurrencyIDList As String = ""
                     For j As Int16 = 0 To arrayPaymentDetail.Count - 1
-                        If arrayPaymentDetail(j).PayTypeID = 1 AndAlso _
+                        If arrayPaymentDetail(j).PayTypeID = PayTypes.Cash AndAlso _
                         arrayPaymentDetail(j).FromCurrencyID <> 0 Then
                             fromCurrencyIDList = fromCurrencyIDList & arrayPaymentDetail(j).FromCurrencyID & ", "
                         End If
@@ -617,7 +617,7 @@ Partial Module PreparePrintReceiptFunction
             Try
                 ' Errors from the counter service order detail are swallowed so the payment and
                 ' footer parts still print.
-                If dtTransDetail.Rows(0)("TransactionAdditionalType") = 1 Then
+                If dtTransDetail.Rows(0)("TransactionAdditionalType") = TransactionAdditionalTypeEnum.CAC_CounterService Then
                     CAC_InsertCounterServiceInvoiceOrderDetailIntoDataTable(clsVariable, transDetail.TransactionID, transDetail.ComputerID)
                 End If
             Catch ex As Exception
@@ -685,17 +685,17 @@ Partial Module PreparePrintReceiptFunction
                             seqAllPayType = seqAllPayType & paymentDetailIndex.PayTypeID & ", "
 
                             Select Case paymentDetailIndex.PayTypeID
-                                Case 2
+                                Case PayTypes.CreditCard
                                     paymentNote_Normal = ReturnCreditCardNoForPrintReceipt(paymentDetailIndex.CreditCardNumber, clsVariable.receiptFormat.PrintCreditCardNoFormat)
-                                Case 4
+                                Case PayTypes.Cheque
                                     paymentNote_Normal = paymentDetailIndex.ChequeNumber
-                                Case 5, 7, 6
+                                Case PayTypes.IncomeTax, PayTypes.WithHoldingTax, PayTypes.Coupon
                                     paymentPaidBy_Normal = paymentDetailIndex.PaidBy
                                 Case 1100
                                     paymentPaidBy_Normal = paymentDetailIndex.PTTLoyaltyCardNo
-                                Case 9
+                                Case PayTypes.DebitCard
                                     paymentPaidBy_Normal = paymentDetailIndex.CreditCardNumber
-                                Case 1101, 1102
+                                Case PayTypes.ChargeToHotel, PayTypes.ChargePointToHotel
                                     hasCreditCardSCBPaymentType = True
                                     paymentPaidBy_Normal = paymentDetailIndex.PayTypeDisplayName
                                 Case 3
@@ -729,12 +729,12 @@ Partial Module PreparePrintReceiptFunction
                                                 paymentNote_Normal = paymentDetailIndex.CreditCardNumber & " : " & paymentDetailIndex.CreditCardHolderName
 
                                             Case 13, 20, 21, 22
-                                                paymentType_Normal = 1300
+                                                paymentType_Normal = PayTypes.PTT_Loyalty
                                                 paymentNote_Normal = paymentDetailIndex.CreditCardNumber
                                                 paymentPaidBy_Normal = paymentDetailIndex.CreditCardApprovalCode
 
                                             Case 14
-                                                paymentType_Normal = 1301
+                                                paymentType_Normal = PayTypes.PTT_Point
                                                 paymentNote_Normal = paymentDetailIndex.CreditCardNumber
                                                 paymentPaidBy_Normal = paymentDetailIndex.CreditCardApprovalCode
 
@@ -759,7 +759,7 @@ Partial Module PreparePrintReceiptFunction
                             End Select
 
                             Select Case paymentDetailIndex.PayTypeID
-                                Case 6
+                                Case PayTypes.Coupon
                                     hasRedeemPtPayment = True
                                 ' CACRedeemPayType is 0 when company 4 is not in use. The guard
                                 ' stops a pay type of 0 from matching this Case and marking a
@@ -790,7 +790,7 @@ Partial Module PreparePrintReceiptFunction
                             ' in arrayPaymentDetail of the last cash payment, or -1 when there is
                             ' none.
                             Select Case paymentType_Normal
-                                Case 1
+                                Case PayTypes.Cash
                                     cashPayment_Normal = cashPayment_Normal + paymentDetailIndex.CashChange
                                     indexCash = r
                                 Case Else
@@ -843,7 +843,7 @@ Partial Module PreparePrintReceiptFunction
 
                 'Prepare PayTypeFunction data (ex. Get voucher/coupon information) & Insert description into Printer
                 '======================================
-                If transDetail.SaleMode = 4 Then
+                If transDetail.SaleMode = SaleMode.Deposit Then
                     'if SaleMode = 4 Then insert PaymentForDeposit else insert PaymentNormal
                     InsertReceiptPaymentDetailForDepositTransactionIntoDataTable(clsVariable, dtDepositTransactionDetail, arrayPaymentDetailForPrint, indexCash, cashPayment_Normal, cashChangePayment_Normal, FrontUtil.clsUtilData.POSPrintReceiptFromOPOS)
                 Else
@@ -941,7 +941,7 @@ Partial Module PreparePrintReceiptFunction
             End If
 
             If printAtPayBill = True Then
-                If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 71, 0) = 1 Then
+                If GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintReprintBillDetailAtFooter, 0) = 1 Then
                     InsertNumberOfPrintBillDetailIntoDataTable(clsVariable, transDetail.NoPrintBillDetail)
                 End If
             End If
@@ -1096,7 +1096,7 @@ Partial Module PreparePrintReceiptFunction
                         InsertReceiptBarCodeIntoDataTable(clsVariable, (Not printAtPayBill), dtTransDetail.Rows(0), transactionReceiptNo)
                     End If
 
-                    If printAtPayBill = True AndAlso GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 138, 0) <> 0 Then
+                    If printAtPayBill = True AndAlso GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintQRSurveyInBill, 0) <> 0 Then
                         InsertQRSurveyIntoDataTable(clsVariable, dtTransDetail.Rows(0), transactionReceiptNo)
                     End If
 
