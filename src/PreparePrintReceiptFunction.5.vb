@@ -277,7 +277,7 @@ Partial Module PreparePrintReceiptFunction
                         Dim szVoidReason As String
                         Dim dVoidDate As Date
 
-                        Dim dt4 As DataTable
+                        Dim dtVoidStaff As DataTable
                         ' A null VoidReason prints as empty.
                         If (Not (IsDBNull(dtTransactionDetail.Rows(0).Item("VoidReason")))) Then
                             szVoidReason = dtTransactionDetail.Rows(0).Item("VoidReason")
@@ -294,16 +294,16 @@ Partial Module PreparePrintReceiptFunction
                             dVoidDate = POSDBSQLFront.POSUtilSQL.GetServerCurrentDateTime(.POSDBUtil, .POSConn)
                         End If
 
-                        dt4 = POSDBSQLFront.POSMemberStaff.GetStaffDetail(.POSDBUtil, _
+                        dtVoidStaff = POSDBSQLFront.POSMemberStaff.GetStaffDetail(.POSDBUtil, _
                                                                   .POSConn, _
                                                                   dtTransactionDetail.Rows(0).Item("VoidStaffID"))
                         ' A staff ID with no match prints blank code and name instead of failing.
-                        If (dt4.Rows.Count = 0) Then
+                        If (dtVoidStaff.Rows.Count = 0) Then
                             szStaffCode = ""
                             szStaffName = ""
                         Else
-                            szStaffCode = dt4.Rows(0).Item("StaffCode")
-                            szStaffName = dt4.Rows(0).Item("StaffFirstName")
+                            szStaffCode = dtVoidStaff.Rows(0).Item("StaffCode")
+                            szStaffName = dtVoidStaff.Rows(0).Item("StaffFirstName")
                         End If
                         ' For a void, the void header is added before the normal receipt header,
                         ' so it prints above it.
@@ -325,9 +325,9 @@ Partial Module PreparePrintReceiptFunction
                                                                                             35)
                 End Select
 
-                Dim szCanceledReasonAndVoidDoneByStaff As String
-                Dim szOpenStaffCode As String
-                Dim szOpenStaffName As String
+                Dim szPaidTime As String
+                Dim szPaidStaffCode As String
+                Dim szPaidStaffName As String
 
                 Dim szTransactionName As String
                 Dim intNoCustomer As Integer = 0
@@ -336,10 +336,10 @@ Partial Module PreparePrintReceiptFunction
                 Dim dEndTime As DateTime
                 Dim dPaidTime As DateTime
 
-                ' Despite its name, this variable holds the paid time as display text. The same
+                ' This holds the paid time as display text. The same
                 ' text is passed to both the customer block and the redeem detail.
                 If (Not (IsDBNull(dtTransactionDetail.Rows(0).Item("PaidTime")))) Then
-                    szCanceledReasonAndVoidDoneByStaff = pRoMiSeUtil.FormatDateTimeForDisplay(dtTransactionDetail.Rows(0).Item("PaidTime"), clsUtilData.StringFormat_PrintReceiptDateTime, clsUtilData.CurrentCultureString)
+                    szPaidTime = pRoMiSeUtil.FormatDateTimeForDisplay(dtTransactionDetail.Rows(0).Item("PaidTime"), clsUtilData.StringFormat_PrintReceiptDateTime, clsUtilData.CurrentCultureString)
                 Else
                     ' dBillDate is assigned only on this branch.
                     dBillDate = dtTransactionDetail.Rows(0).Item("SaleDate")
@@ -347,7 +347,7 @@ Partial Module PreparePrintReceiptFunction
                     ' the local clock (Now), not the server. A sale date combined with a local
                     ' time of 14:05:09 prints that date at 14:05:09.
                     dPaidTime = New Date(dBillDate.Year, dBillDate.Month, dBillDate.Day, Now.Hour, Now.Minute, Now.Second)
-                    szCanceledReasonAndVoidDoneByStaff = pRoMiSeUtil.FormatDateTimeForDisplay(dPaidTime, clsUtilData.StringFormat_PrintReceiptDateTime, clsUtilData.CurrentCultureString)
+                    szPaidTime = pRoMiSeUtil.FormatDateTimeForDisplay(dPaidTime, clsUtilData.StringFormat_PrintReceiptDateTime, clsUtilData.CurrentCultureString)
                 End If
 
                 Dim dtPaidStaff As DataTable
@@ -358,14 +358,14 @@ Partial Module PreparePrintReceiptFunction
                                                                           dtTransactionDetail.Rows(0).Item("PaidStaffID"))
                 ' With no paid staff found, code and name are blank.
                 If (dtPaidStaff.Rows.Count = 0) Then
-                    szOpenStaffCode = ""
-                    szOpenStaffName = ""
+                    szPaidStaffCode = ""
+                    szPaidStaffName = ""
                 Else
-                    szOpenStaffCode = dtPaidStaff.Rows(0).Item("StaffCode")
-                    szOpenStaffName = dtPaidStaff.Rows(0).Item("StaffFirstName")
+                    szPaidStaffCode = dtPaidStaff.Rows(0).Item("StaffCode")
+                    szPaidStaffName = dtPaidStaff.Rows(0).Item("StaffFirstName")
                 End If
 
-                Dim szReprintReceiptDetail As String = ""
+                Dim szTableName As String = ""
 
                 ' A null TransactionName becomes an empty string.
                 If (Not (IsDBNull(dtTransactionDetail.Rows(0).Item("TransactionName")))) Then
@@ -393,22 +393,22 @@ Partial Module PreparePrintReceiptFunction
                 ' customer block blank.
                 Call POSPrintReceiptModule.InsertReceiptNoAndCustomerDetailIntoDataTable(clsVariable, _
                                                                                 drPOS, _
-                                                                                szCanceledReasonAndVoidDoneByStaff, _
+                                                                                szPaidTime, _
                                                                                 True, _
                                                                                 transactionReceiptNo, _
                                                                                 "", _
                                                                                 "", _
                                                                                 "", _
                                                                                 "", _
-                                                                                szOpenStaffCode, _
-                                                                                szOpenStaffName, _
+                                                                                szPaidStaffCode, _
+                                                                                szPaidStaffName, _
                                                                                 dtTransactionDetail.Rows(0).Item("OpenStaffID"), _
                                                                                 szTransactionName, _
                                                                                 dtTransactionDetail.Rows(0).Item("MemberDiscountID"), _
                                                                                 dtTransactionDetail.Rows(0).Item("StaffDiscountID"), _
                                                                                 clsUtilData.POSCurrentInterface, _
                                                                                 False, _
-                                                                                szReprintReceiptDetail, _
+                                                                                szTableName, _
                                                                                 intNoCustomer, _
                                                                                 intNoCustomer, _
                                                                                 -1, _
@@ -432,7 +432,7 @@ Partial Module PreparePrintReceiptFunction
                 Call POSPrintReceiptModule.TELROMEX_InsertRedeemLoyaltyDetailIntoDataTable(clsVariable, _
                                                                                         transID, _
                                                                                         transComID, _
-                                                                                        szCanceledReasonAndVoidDoneByStaff, _
+                                                                                        szPaidTime, _
                                                                                         isFrontTable)
             Catch ex As Exception
                 ' MsgBox blocks until the user dismisses it. Only after that is the error written
