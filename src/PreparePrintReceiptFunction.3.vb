@@ -63,7 +63,7 @@ Partial Module PreparePrintReceiptFunction
         ' Sale mode 4 copies the amount, charge, VAT and percent columns from the first
         ' deposit row over the first row of dtTranDetail. This only happens when deposit rows
         ' exist. dtTranDetail must already have a row here.
-        If transDetail.SaleMode = 4 Then
+        If transDetail.SaleMode = SaleModeEnum.Deposit Then
             dtTranSaleModeFromTransPayment = GetDepositTransactionDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID)
             If dtTranSaleModeFromTransPayment.Rows.Count <> 0 Then
                 dtTranDetail.Rows(0)("TransactionExcludeVAT") = dtTranSaleModeFromTransPayment.Rows(0)("TransactionExcludeVAT")
@@ -220,7 +220,7 @@ Partial Module PreparePrintReceiptFunction
 
                 ' Any non-zero PayTypeFunction blanks the card or cheque text set by the cases
                 ' above.
-                If ppdd.PayTypeFunction <> 0 Then
+                If ppdd.PayTypeFunction <> PayTypeFunction.None Then
                     paymentCreditCardNo = ""
                 End If
 
@@ -263,13 +263,13 @@ Partial Module PreparePrintReceiptFunction
             ' server time. For example, a bill opened at 12:10 and printed at 12:45 prints the
             ' date followed by "12:10 - 12:45".
             Select Case clsUtilData.POSShopProperty("PrintOpenTimeInReceipt")
-                Case 1  '// Print Open Time to Close Time
+                Case PrnOpenDateTimeType.PrintOpenTimeAndPayTime  '// Print Open Time to Close Time
                     '// Get Current Time of this Server for Draw Temporary bill and Printing Short Form Receipt
                     transCurrentSystemDateTime = GetServerCurrentDateTime(clsVariable.POSDBUtil, clsVariable.POSConn)   'Assign that Date value into Transaction SaleDate
                     paymentPaidByText = FormatDateTimeForDisplay(transCurrentSystemDateTime, clsUtilData.StringFormat_PrintReceiptDate, clsUtilData.CurrentCultureString) & " " & _
                         FormatDateTimeForDisplay(transDetail.OpenTime, clsUtilData.StringFormat_Time, clsUtilData.CurrentCultureString) & " - " & _
                         FormatDateTimeForDisplay(transCurrentSystemDateTime, clsUtilData.StringFormat_Time, clsUtilData.CurrentCultureString)
-                Case 2
+                Case PrnOpenDateTimeType.PrintSaleDate
                     '// Print Transaction SaleDate only
                     paymentPaidByText = FormatDateTimeForDisplay(transSaleDate, clsUtilData.StringFormat_PrintReceiptDate, clsUtilData.CurrentCultureString)
                 Case Else
