@@ -774,7 +774,7 @@ Partial Module PreparePrintReceiptFunction
                             ' Payments with a pay type function print no note on their payment
                             ' line; their details are printed later, once per function, by
                             ' PrintReceiptPayTypeFunction.
-                            If paymentDetailIndex.PayTypeFunction <> 0 Then
+                            If paymentDetailIndex.PayTypeFunction <> PayTypeFunction.None Then
                                 'for Specific PayTypeFunction
                                 paymentNote_Normal = ""
                             End If
@@ -817,7 +817,7 @@ Partial Module PreparePrintReceiptFunction
 
                             'Prepare PayTypeFunction data (ex. Get voucher/coupon information)
                             '======================================
-                            If paymentDetailIndex.PayTypeFunction <> 0 Then
+                            If paymentDetailIndex.PayTypeFunction <> PayTypeFunction.None Then
                                 haveFunction_Normal = False
                                 ' Each pay type function is recorded once, in the order first
                                 ' seen, however many payments use it. The array grows by one
