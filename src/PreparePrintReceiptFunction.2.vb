@@ -639,7 +639,7 @@ Partial Module PreparePrintReceiptFunction
                 Dim paymentAmount_Normal As Decimal
                 Dim paymentPaidBy_Normal As String
                 Dim paymentNote_Normal As String
-                Dim paymentDetailIndex As PaymentDetail_Data
+                Dim paymentDetail As PaymentDetail_Data
                 Dim haveFunction_Normal As Boolean
                 Dim isPrintPaymentDetailNormal As Boolean
 
@@ -661,49 +661,49 @@ Partial Module PreparePrintReceiptFunction
                 ' others. With it off, a single pass takes every payment.
                 For payFlag As Int16 = 0 To loopPayment - 1 'run first time for normail payType, and next time for PTT payType
                     For r As Int16 = 0 To arrayPaymentDetail.Count - 1
-                        paymentDetailIndex = arrayPaymentDetail(r)
+                        paymentDetail = arrayPaymentDetail(r)
                         If payFlag = 0 Then
                             If FrontUtil.clsUtilData.POSPTTProperty.HasLoyaltyFeature = False Then
                                 isPrintPaymentDetailNormal = True
                             Else
-                                isPrintPaymentDetailNormal = (Not IsTELROMEXPaymentType(paymentDetailIndex))
+                                isPrintPaymentDetailNormal = (Not IsTELROMEXPaymentType(paymentDetail))
                             End If
                         Else
-                            isPrintPaymentDetailNormal = IsTELROMEXPaymentType(paymentDetailIndex)
+                            isPrintPaymentDetailNormal = IsTELROMEXPaymentType(paymentDetail)
                         End If
 
                         'For normail payType, and next time for PTT payType
                         If isPrintPaymentDetailNormal = True Then
 
-                            paymentType_Normal = paymentDetailIndex.PayTypeID
+                            paymentType_Normal = paymentDetail.PayTypeID
 
                             paymentNote_Normal = ""
                             paymentPaidBy_Normal = ""
 
                             ' Every payment adds its PayTypeID to the list, so duplicates are
                             ' kept.
-                            seqAllPayType = seqAllPayType & paymentDetailIndex.PayTypeID & ", "
+                            seqAllPayType = seqAllPayType & paymentDetail.PayTypeID & ", "
 
-                            Select Case paymentDetailIndex.PayTypeID
+                            Select Case paymentDetail.PayTypeID
                                 Case PayTypes.CreditCard
-                                    paymentNote_Normal = ReturnCreditCardNoForPrintReceipt(paymentDetailIndex.CreditCardNumber, clsVariable.receiptFormat.PrintCreditCardNoFormat)
+                                    paymentNote_Normal = ReturnCreditCardNoForPrintReceipt(paymentDetail.CreditCardNumber, clsVariable.receiptFormat.PrintCreditCardNoFormat)
                                 Case PayTypes.Cheque
-                                    paymentNote_Normal = paymentDetailIndex.ChequeNumber
+                                    paymentNote_Normal = paymentDetail.ChequeNumber
                                 Case PayTypes.IncomeTax, PayTypes.WithHoldingTax, PayTypes.Coupon
-                                    paymentPaidBy_Normal = paymentDetailIndex.PaidBy
+                                    paymentPaidBy_Normal = paymentDetail.PaidBy
                                 Case 1100
-                                    paymentPaidBy_Normal = paymentDetailIndex.PTTLoyaltyCardNo
+                                    paymentPaidBy_Normal = paymentDetail.PTTLoyaltyCardNo
                                 Case PayTypes.DebitCard
-                                    paymentPaidBy_Normal = paymentDetailIndex.CreditCardNumber
+                                    paymentPaidBy_Normal = paymentDetail.CreditCardNumber
                                 Case PayTypes.ChargeToHotel, PayTypes.ChargePointToHotel
                                     hasCreditCardSCBPaymentType = True
-                                    paymentPaidBy_Normal = paymentDetailIndex.PayTypeDisplayName
+                                    paymentPaidBy_Normal = paymentDetail.PayTypeDisplayName
                                 Case 3
                                     ' Only pay type 3 turns on the card balance block, which then
                                     ' lists both prepaid (9) and smart card (3) payments.
                                     hasPrepaidCardPayment = True
                                 Case Else
-                                    paymentPaidBy_Normal = paymentDetailIndex.PayTypeDisplayName
+                                    paymentPaidBy_Normal = paymentDetail.PayTypeDisplayName
                                     Dim chargeToRoom As Boolean
                                     ' Room charge is checked only when one of the two hotel
                                     ' systems is on; when both are on, the first one is used.
@@ -711,9 +711,9 @@ Partial Module PreparePrintReceiptFunction
                                         chargeToRoom = False
                                     Else
                                         If FrontUtil.clsUtilData.POSHasPMSHotelSystem = True Then
-                                            chargeToRoom = FrontUtil.clsUtilData.PMS_IsPaymentChargeToRoom(paymentDetailIndex.PayTypeID)
+                                            chargeToRoom = FrontUtil.clsUtilData.PMS_IsPaymentChargeToRoom(paymentDetail.PayTypeID)
                                         Else
-                                            chargeToRoom = FrontUtil.clsUtilData.CMCPMS_IsPaymentChargeToRoom(paymentDetailIndex.PayTypeID)
+                                            chargeToRoom = FrontUtil.clsUtilData.CMCPMS_IsPaymentChargeToRoom(paymentDetail.PayTypeID)
                                         End If
                                     End If
 
@@ -722,43 +722,43 @@ Partial Module PreparePrintReceiptFunction
                                         ' printed pay type here, so the line is formatted by that
                                         ' type rather than by PayTypeID. Where two fields share
                                         ' one note they are joined with "|".
-                                        Select Case paymentDetailIndex.IsFromEDC
+                                        Select Case paymentDetail.IsFromEDC
                                             Case 110
                                                 paymentNote_Normal = ""
                                             Case 50
-                                                paymentNote_Normal = paymentDetailIndex.CreditCardNumber & " : " & paymentDetailIndex.CreditCardHolderName
+                                                paymentNote_Normal = paymentDetail.CreditCardNumber & " : " & paymentDetail.CreditCardHolderName
 
                                             Case 13, 20, 21, 22
                                                 paymentType_Normal = PayTypes.PTT_Loyalty
-                                                paymentNote_Normal = paymentDetailIndex.CreditCardNumber
-                                                paymentPaidBy_Normal = paymentDetailIndex.CreditCardApprovalCode
+                                                paymentNote_Normal = paymentDetail.CreditCardNumber
+                                                paymentPaidBy_Normal = paymentDetail.CreditCardApprovalCode
 
                                             Case 14
                                                 paymentType_Normal = PayTypes.PTT_Point
-                                                paymentNote_Normal = paymentDetailIndex.CreditCardNumber
-                                                paymentPaidBy_Normal = paymentDetailIndex.CreditCardApprovalCode
+                                                paymentNote_Normal = paymentDetail.CreditCardNumber
+                                                paymentPaidBy_Normal = paymentDetail.CreditCardApprovalCode
 
                                             Case 15
                                                 paymentType_Normal = 1136
-                                                paymentNote_Normal = paymentDetailIndex.CreditCardNumber & "|" & paymentDetailIndex.CreditCardApprovalCode
+                                                paymentNote_Normal = paymentDetail.CreditCardNumber & "|" & paymentDetail.CreditCardApprovalCode
 
                                             Case 16
                                                 paymentType_Normal = 1137
-                                                paymentNote_Normal = paymentDetailIndex.CreditCardNumber & "|" & paymentDetailIndex.PaidBy
+                                                paymentNote_Normal = paymentDetail.CreditCardNumber & "|" & paymentDetail.PaidBy
 
                                             Case 17
                                                 paymentType_Normal = 1138
-                                                paymentNote_Normal = paymentDetailIndex.CreditCardNumber & "|" & paymentDetailIndex.PaidBy
+                                                paymentNote_Normal = paymentDetail.CreditCardNumber & "|" & paymentDetail.PaidBy
 
                                             Case Else
-                                                paymentNote_Normal = paymentDetailIndex.PaidBy
+                                                paymentNote_Normal = paymentDetail.PaidBy
                                         End Select
                                     Else
-                                        paymentNote_Normal = PMS_PrintRoomAndGeustName(clsVariable, paymentDetailIndex.CreditCardNumber, paymentDetailIndex.PaidBy)
+                                        paymentNote_Normal = PMS_PrintRoomAndGeustName(clsVariable, paymentDetail.CreditCardNumber, paymentDetail.PaidBy)
                                     End If
                             End Select
 
-                            Select Case paymentDetailIndex.PayTypeID
+                            Select Case paymentDetail.PayTypeID
                                 Case PayTypes.Coupon
                                     hasRedeemPtPayment = True
                                 ' CACRedeemPayType is 0 when company 4 is not in use. The guard
@@ -774,15 +774,15 @@ Partial Module PreparePrintReceiptFunction
                             ' Payments with a pay type function print no note on their payment
                             ' line; their details are printed later, once per function, by
                             ' PrintReceiptPayTypeFunction.
-                            If paymentDetailIndex.PayTypeFunction <> PayTypeFunction.None Then
+                            If paymentDetail.PayTypeFunction <> PayTypeFunction.None Then
                                 'for Specific PayTypeFunction
                                 paymentNote_Normal = ""
                             End If
 
                             'change originalPayType Displayname instead paidBy (ex. If Bank = true Then get BankDetail 
-                            If paymentDetailIndex.IsDisplayNameByOriginalPayType = 1 And paymentDetailIndex.OriginalPayTypeID <> 0 Then
-                                paymentPaidBy_Normal = PrintReceiptMySQL.GetPaymentDisplayName(clsVariable.POSDBUtil, clsVariable.POSConn, paymentDetailIndex.OriginalPayTypeID, dtPaidByAndOriginalPayTypeName)
-                                paymentType_Normal = paymentDetailIndex.OriginalPayTypeID
+                            If paymentDetail.IsDisplayNameByOriginalPayType = 1 And paymentDetail.OriginalPayTypeID <> 0 Then
+                                paymentPaidBy_Normal = PrintReceiptMySQL.GetPaymentDisplayName(clsVariable.POSDBUtil, clsVariable.POSConn, paymentDetail.OriginalPayTypeID, dtPaidByAndOriginalPayTypeName)
+                                paymentType_Normal = paymentDetail.OriginalPayTypeID
                             End If
 
                             ' This tests the pay type after the EDC and original-pay-type
@@ -791,46 +791,46 @@ Partial Module PreparePrintReceiptFunction
                             ' none.
                             Select Case paymentType_Normal
                                 Case PayTypes.Cash
-                                    cashPayment_Normal = cashPayment_Normal + paymentDetailIndex.CashChange
+                                    cashPayment_Normal = cashPayment_Normal + paymentDetail.CashChange
                                     indexCash = r
                                 Case Else
-                                    If paymentDetailIndex.IsDisplayCashChange = True Then
-                                        cashChangePayment_Normal = cashChangePayment_Normal + paymentDetailIndex.CashChange
+                                    If paymentDetail.IsDisplayCashChange = True Then
+                                        cashChangePayment_Normal = cashChangePayment_Normal + paymentDetail.CashChange
                                     End If
                             End Select
 
-                            paymentAmount_Normal = paymentDetailIndex.PayPrice
+                            paymentAmount_Normal = paymentDetail.PayPrice
                             ' Adjust-amount entries never print as their own line. Their PayPrice
                             ' is added to the payment whose PayID equals the entry's CardID. For
                             ' example, PayID 5 paying 100 plus an adjust entry with CardID 5 and
                             ' PayPrice -3 prints one line of 97.
-                            If paymentDetailIndex.IsAdjustAmountPayType = False Then
-                                If paymentDetailIndex.AdjustAmountToPayType <> 0 Then
+                            If paymentDetail.IsAdjustAmountPayType = False Then
+                                If paymentDetail.AdjustAmountToPayType <> 0 Then
                                     For t As Int16 = 0 To arrayPaymentDetail.Count - 1
-                                        If arrayPaymentDetail(t).IsAdjustAmountPayType And paymentDetailIndex.PayID = arrayPaymentDetail(t).CardID Then
+                                        If arrayPaymentDetail(t).IsAdjustAmountPayType And paymentDetail.PayID = arrayPaymentDetail(t).CardID Then
                                             paymentAmount_Normal = paymentAmount_Normal + arrayPaymentDetail(t).PayPrice
                                         End If
                                     Next
                                 End If
-                                PrintPaymentDetail_Data.InsertPrintPaymentDataIntoList(arrayPaymentDetailForPrint, paymentType_Normal, paymentDetailIndex.PayTypeDisplayName, paymentAmount_Normal, paymentPaidBy_Normal, paymentNote_Normal, paymentDetailIndex.CreditCardType, paymentDetailIndex.CardID, paymentDetailIndex.PaymentVAT, paymentDetailIndex.FromCurrencyID, paymentDetailIndex.FromCurrencyPrice, paymentDetailIndex.ExchangeRate, paymentDetailIndex.MainCurrencyRatio)
+                                PrintPaymentDetail_Data.InsertPrintPaymentDataIntoList(arrayPaymentDetailForPrint, paymentType_Normal, paymentDetail.PayTypeDisplayName, paymentAmount_Normal, paymentPaidBy_Normal, paymentNote_Normal, paymentDetail.CreditCardType, paymentDetail.CardID, paymentDetail.PaymentVAT, paymentDetail.FromCurrencyID, paymentDetail.FromCurrencyPrice, paymentDetail.ExchangeRate, paymentDetail.MainCurrencyRatio)
                             End If
 
                             'Prepare PayTypeFunction data (ex. Get voucher/coupon information)
                             '======================================
-                            If paymentDetailIndex.PayTypeFunction <> PayTypeFunction.None Then
+                            If paymentDetail.PayTypeFunction <> PayTypeFunction.None Then
                                 haveFunction_Normal = False
                                 ' Each pay type function is recorded once, in the order first
                                 ' seen, however many payments use it. The array grows by one
                                 ' element per new function.
                                 For i As Int16 = 0 To arrPaymentFunction_Normal.Length - 1
-                                    If arrPaymentFunction_Normal(i) = paymentDetailIndex.PayTypeFunction Then
+                                    If arrPaymentFunction_Normal(i) = paymentDetail.PayTypeFunction Then
                                         haveFunction_Normal = True
                                         Exit For
                                     End If
                                 Next
                                 If haveFunction_Normal = False Then
                                     ReDim Preserve arrPaymentFunction_Normal(arrPaymentFunction_Normal.Length)
-                                    arrPaymentFunction_Normal(arrPaymentFunction_Normal.Length - 1) = paymentDetailIndex.PayTypeFunction
+                                    arrPaymentFunction_Normal(arrPaymentFunction_Normal.Length - 1) = paymentDetail.PayTypeFunction
                                 End If
                             End If
                         End If
@@ -863,10 +863,10 @@ Partial Module PreparePrintReceiptFunction
                             hasPayTypeVAT = True
                         Case Else
                             For y As Int16 = 0 To arrayPaymentDetail.Count - 1
-                                paymentDetailIndex = arrayPaymentDetail(y)
-                                If paymentDetailIndex.IsOtherReceipt = False Then
+                                paymentDetail = arrayPaymentDetail(y)
+                                If paymentDetail.IsOtherReceipt = False Then
                                     hasPayTypeVAT = True
-                                ElseIf paymentDetailIndex.IsVAT = True And paymentDetailIndex.IsOtherReceipt = True Then
+                                ElseIf paymentDetail.IsVAT = True And paymentDetail.IsOtherReceipt = True Then
                                     hasPayTypeVAT = True
                                 End If
                             Next
@@ -883,14 +883,14 @@ Partial Module PreparePrintReceiptFunction
                     arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(1, 5, FrontUtil.POSLanguageFunction.GetLanguageText(24, 1, "Current amount in card"), "", ""))
 
                     For i As Int16 = 0 To arrayPaymentDetail.Count - 1
-                        paymentDetailIndex = arrayPaymentDetail(i)
-                        Select Case paymentDetailIndex.PayTypeID
+                        paymentDetail = arrayPaymentDetail(i)
+                        Select Case paymentDetail.PayTypeID
                             Case 9
-                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, FrontUtil.POSLanguageFunction.GetLanguageText(24, 2, "Prepaid Card : ") & paymentDetailIndex.CreditCardNumber, "", Format(paymentDetailIndex.CardCurrentAmountMoney, FrontUtil.clsUtilData.StringFormat_Price)))
+                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, FrontUtil.POSLanguageFunction.GetLanguageText(24, 2, "Prepaid Card : ") & paymentDetail.CreditCardNumber, "", Format(paymentDetail.CardCurrentAmountMoney, FrontUtil.clsUtilData.StringFormat_Price)))
 
                             Case 3
 
-                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, FrontUtil.POSLanguageFunction.GetLanguageText(24, 3, "Smart Card : ") & paymentDetailIndex.CardID, "", Format(paymentDetailIndex.CardCurrentAmountMoney, FrontUtil.clsUtilData.StringFormat_Price)))
+                                arrayPOSReceiptData.Add(PrintReceiptOrder_Data.NewReceiptData(5, 5, FrontUtil.POSLanguageFunction.GetLanguageText(24, 3, "Smart Card : ") & paymentDetail.CardID, "", Format(paymentDetail.CardCurrentAmountMoney, FrontUtil.clsUtilData.StringFormat_Price)))
                         End Select
                     Next
 
