@@ -430,7 +430,7 @@ Partial Module PreparePrintReceiptFunction
 
                     ' This branch uses the sale mode stored in the transaction row, not
                     ' transDetail.SaleMode.
-                    If dtTransDetail.Rows(0)("SaleMode") = 4 Then
+                    If dtTransDetail.Rows(0)("SaleMode") = SaleMode.Deposit Then
                         dtPromotion = POSDBSQLFront.POSManagePriceAndDiscountSQL.GetPromotionNameInDepositOrderPromotionDetailForDisplaySummary(clsVariable.POSDBUtil, clsVariable.POSConn, transDetail.TransactionID, transDetail.ComputerID, "")
                     Else
                         Select Case clsVariable.receiptFormat.ReceiptFormType

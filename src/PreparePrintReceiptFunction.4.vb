@@ -145,7 +145,7 @@ Partial Module PreparePrintReceiptFunction
             ' copied from the deposit record over the in-memory transaction row, so every later
             ' read of these columns uses deposit values. If no deposit row exists, the
             ' transaction's own values stay.
-            If transactionDetail.Rows(0).Item("SaleMode") = 4 Then
+            If transactionDetail.Rows(0).Item("SaleMode") = SaleMode.Deposit Then
                 depositTransactionDetail = POSDBSQLFront.POSManageTransaction.GetDepositTransactionDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID)
                 If depositTransactionDetail.Rows.Count <> 0 Then
                     transactionDetail.Rows(0).Item("TransactionExcludeVAT") = depositTransactionDetail.Rows(0).Item("TransactionExcludeVAT")
@@ -261,7 +261,7 @@ Partial Module PreparePrintReceiptFunction
                         If pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.PrintTableZoneAtTopOfHeader, 0) = 1 Then
                             Call InsertReceiptTableZoneAtTopOfHeaderIntoDataTable(PrintReceiptMySQL.GetTableZoneName(clsVariable.POSDBUtil, clsVariable.POSConn, CInt(transactionDetail.Rows(0).Item("TableID"))))
                         End If
-                    ElseIf transactionDetail.Rows(0).Item("SaleMode") <> 4 Then
+                    ElseIf transactionDetail.Rows(0).Item("SaleMode") <> SaleMode.Deposit Then
                         If IsDBNull(transactionDetail.Rows(0).Item("QueueName")) Then
                             transactionDetail.Rows(0).Item("QueueName") = ""
                         End If
@@ -365,7 +365,7 @@ Partial Module PreparePrintReceiptFunction
                         If pRoMiSeProgramProperty.ProgramPropertyFunction.GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, ProgramPropertyEnum.PrintTableZoneAtTopOfHeader, 0) = 1 Then
                             Call InsertReceiptTableZoneAtTopOfHeaderIntoDataTable(PrintReceiptMySQL.GetTableZoneName(clsVariable.POSDBUtil, clsVariable.POSConn, CInt(transactionDetail.Rows(0).Item("TableID"))))
                         End If
-                    ElseIf transactionDetail.Rows(0).Item("SaleMode") <> 4 Then
+                    ElseIf transactionDetail.Rows(0).Item("SaleMode") <> SaleMode.Deposit Then
                         If IsDBNull(transactionDetail.Rows(0).Item("QueueName")) Then
                             transactionDetail.Rows(0).Item("QueueName") = ""
                         End If
@@ -565,7 +565,7 @@ Partial Module PreparePrintReceiptFunction
 
                     ' Deposit transactions read their promotion summary from the deposit tables.
                     ' The Philippines SCD and PDS forms use the export-sale tables.
-                    If transactionDetail.Rows(0).Item("SaleMode") = 4 Then
+                    If transactionDetail.Rows(0).Item("SaleMode") = SaleMode.Deposit Then
                         promotionSummaryDetail = POSDBSQLFront.POSManagePriceAndDiscountSQL.GetPromotionNameInDepositOrderPromotionDetailForDisplaySummary(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, "")
                     Else
                         Select Case clsVariable.receiptFormat.ReceiptFormType
@@ -621,7 +621,7 @@ Partial Module PreparePrintReceiptFunction
                     payByVoucherDetail = PrintReceiptMySQL.GetPayByVoucherDetail(clsVariable.POSDBUtil, clsVariable.POSConn, FrontUtil.clsUtilData.dtPayByVoucherField, transID, transComID, False)
 
                     'Get Other Income
-                    If transactionDetail.Rows(0).Item("SaleMode") = 4 Then
+                    If transactionDetail.Rows(0).Item("SaleMode") = SaleMode.Deposit Then
                         otherIncomeDetail = POSDBSQLFront.POSManageTransaction.ListDepositOtherIncomeDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID)
                     Else
                         otherIncomeDetail = POSDBSQLFront.POSManageTransaction.ListOtherIncomeDetail(clsVariable.POSDBUtil, clsVariable.POSConn, transID, transComID, False)
@@ -974,7 +974,7 @@ Partial Module PreparePrintReceiptFunction
             Select Case transactionDetail.Rows(0).Item("SaleMode")
                 ' Sale mode 4 prints its payments against the deposit record. Other modes also
                 ' print the average per customer.
-                Case 4
+                Case SaleMode.Deposit
                     Call InsertReceiptPaymentDetailForDepositTransactionIntoDataTable(clsVariable, depositTransactionDetail, paymentDataList, indexCash, _
                                                                                         balanceAmount, totalChequeAmount, FrontUtil.clsUtilData.POSPrintReceiptFromOPOS)
                 Case Else
