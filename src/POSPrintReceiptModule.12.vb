@@ -23,7 +23,7 @@ Partial Module POSPrintReceiptModule
     ''' Draws every row of arrayPOSReceiptData in list order. HasMorePages is never set, so
     ''' everything is drawn on this single page.
     ''' </summary>
-    Private Sub pdocInvoice_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles pdocReceiptInvoice.PrintPage
+    Private Sub pdocReceiptInvoice_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles pdocReceiptInvoice.PrintPage
         Dim paperWidth As Integer = POSReceiptPrinter.PaperWidth
         Dim leftMarginPosition As Integer = POSReceiptPrinter.MarginLeft
         Dim rightMarginPosition As Integer = leftMarginPosition + paperWidth

@@ -258,7 +258,7 @@ Partial Module POSPrintReceiptModule
     ''' Joins room and guest with " - " only when both are present. For example, "512" and "" give
     ''' "Room No : 512". A blank or whitespace-only room number gives the guest name alone.
     ''' </summary>
-    Friend Function PMS_PrintRoomAndGeustName(ByVal clsVariable As ClassGlobalVariable, ByVal roomNumber As String, ByVal guestName As String) As String
+    Friend Function PMS_PrintRoomAndGuestName(ByVal clsVariable As ClassGlobalVariable, ByVal roomNumber As String, ByVal guestName As String) As String
         Dim txtInLine As String = ""
 
         If Trim(roomNumber) <> "" Then

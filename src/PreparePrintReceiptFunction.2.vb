@@ -754,7 +754,7 @@ Partial Module PreparePrintReceiptFunction
                                                 paymentNote_Normal = paymentDetail.PaidBy
                                         End Select
                                     Else
-                                        paymentNote_Normal = PMS_PrintRoomAndGeustName(clsVariable, paymentDetail.CreditCardNumber, paymentDetail.PaidBy)
+                                        paymentNote_Normal = PMS_PrintRoomAndGuestName(clsVariable, paymentDetail.CreditCardNumber, paymentDetail.PaidBy)
                                     End If
                             End Select
 

@@ -207,7 +207,7 @@ Partial Module PreparePrintReceiptFunction
                             End Select
 
                         Else
-                            paymentCreditCardNo = PMS_PrintRoomAndGeustName(clsVariable, ppdd.CreditCardNumber, ppdd.PaidBy)
+                            paymentCreditCardNo = PMS_PrintRoomAndGuestName(clsVariable, ppdd.CreditCardNumber, ppdd.PaidBy)
                         End If
                 End Select
 

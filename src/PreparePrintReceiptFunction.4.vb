@@ -845,7 +845,7 @@ Partial Module PreparePrintReceiptFunction
                                             payCreditCardNoForPrintBill = paymentDetail.Rows(jj).Item("PaidByName")
                                     End Select
                                 Else
-                                    payCreditCardNoForPrintBill = PMS_PrintRoomAndGeustName(clsVariable, paymentDetail.Rows(jj).Item("CreditCardNo"), paymentDetail.Rows(jj).Item("PaidByName"))
+                                    payCreditCardNoForPrintBill = PMS_PrintRoomAndGuestName(clsVariable, paymentDetail.Rows(jj).Item("CreditCardNo"), paymentDetail.Rows(jj).Item("PaidByName"))
                                 End If
                         End Select
                         ' Pay types with a function print no card text here, because the function
