@@ -97,8 +97,8 @@ Partial Module POSPrintReceiptModule
     End Sub
 
     Friend Sub InsertQRSurveyIntoDataTable(ByVal clsVariable As ClassGlobalVariable, ByVal rTransDetail As DataRow, ByVal receiptNo As String)
-        ' Property 138 selects the survey format; 0 or any other value prints no QR.
-        Select Case GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, 138, 0)
+        ' The QR survey property selects the survey format; 0 or any other value prints no QR.
+        Select Case GetProgramPropertyValue(FrontUtil.clsUtilData.POSProgramPropertyList, pRoMiSeProgramProperty.ProgramPropertyEnum.PrintQRSurveyInBill, 0)
             Case 1
                 InsertQRSurveyForSysariaIntoDataTable(clsVariable, rTransDetail, receiptNo)
 
